@@ -1,0 +1,117 @@
+Imports CrystalDecisions.CrystalReports.Engine, CrystalDecisions.Shared
+
+''' <summary>
+''' Builds a DataTable from the listaXsd columns and writes its schema. It then fills the table,
+''' binds it to the .rpt file, applies the parameters and exports a PDF.
+''' </summary>
+Public Class CrystalReportHelper
+    Private _RptPath As String
+    Private _ExportPath As String
+    Private _XsdPath As String
+    Private _DataName As String
+    Private _ListaParametrosHelper As New Dictionary(Of String, Object)
+    Private _ListaXsd As New Dictionary(Of String, Type)
+    Private _ListaData As List(Of QuaneRixCR.CrystalReportsAsistant.IObjectable)
+    Private _Dt As DataTable
+
+
+    Sub New(ByVal dataName As String, ByVal rptPath As String, ByVal exportPath As String, ByVal xsdPath As String, ByVal listaXsd As Dictionary(Of String, String), ByVal listaDatos As IEnumerable(Of QuaneRixCR.CrystalReportsAsistant.IObjectable))
+        _RptPath = rptPath
+        _ExportPath = exportPath
+        ' listaDatos must be a List(Of IObjectable) or Nothing. Any other IEnumerable makes CType
+        ' throw InvalidCastException.
+        _ListaData = CType(listaDatos, List(Of QuaneRixCR.CrystalReportsAsistant.IObjectable))
+        _DataName = dataName
+        _XsdPath = xsdPath
+
+        For Each pair As KeyValuePair(Of String, String) In listaXsd
+            ' Type names must resolve through Type.GetType. Types outside the current assembly and
+            ' mscorlib need assembly-qualified names.
+            _ListaXsd.Add(pair.Key, Type.GetType(pair.Value))
+        Next
+    End Sub
+
+    Public Sub AddParameters(ByVal nombre As String, ByVal valor As Object)
+        ' Adding the same parameter name twice throws ArgumentException.
+        _ListaParametrosHelper.Add(nombre, valor)
+    End Sub
+
+    Public Sub LoadReportFromDataTable()
+        Dim Rpt As New ReportDocument()
+        Try
+            Rpt.Load(_RptPath)
+
+            _Dt = XsdGenerate()
+
+            FillDataTable(_Dt)
+
+            Rpt.SetDataSource(_Dt)
+
+            For Each p As ParameterField In ParametrosInforme()
+                ' CrearParametro adds exactly one discrete value per parameter, so the first value
+                ' is the whole value.
+                Rpt.SetParameterValue(p.Name, p.CurrentValues(0))
+            Next
+
+            Rpt.ExportToDisk(ExportFormatType.PortableDocFormat, _ExportPath)
+
+        Catch ex As Exception
+
+
+            Throw
+        End Try
+    End Sub
+
+    Private Function ParametrosInforme() As ParameterFields
+        Dim paramFields As New ParameterFields
+
+        For Each pair As KeyValuePair(Of String, Object) In _ListaParametrosHelper
+            paramFields.Add(CrearParametro(pair.Key, pair.Value))
+        Next
+
+        Return paramFields
+    End Function
+
+    Private Function CrearParametro(ByVal nombre As String, ByVal valor As Object) As ParameterField
+        Dim paramField As ParameterField = New ParameterField
+        paramField.ParameterFieldName = nombre
+        Dim paramDiscrete1 As ParameterDiscreteValue = New ParameterDiscreteValue
+        paramDiscrete1.Value = valor
+        paramField.CurrentValues.Add(paramDiscrete1)
+        Return paramField
+    End Function
+
+    Private Function XsdGenerate() As DataTable
+        ' Crea xsd del dataTable
+        Dim dt As DataTable = ItemDataTable()
+        Dim dsXsd As New DataSet
+        dsXsd.Tables.Add(dt)
+        ' Overwrites any existing schema file at _XsdPath on every load.
+        dsXsd.WriteXmlSchema(_XsdPath)
+
+        Return dt
+    End Function
+
+    Private Function ItemDataTable() As DataTable
+        Dim dt As New DataTable
+        dt.TableName = _DataName
+        For Each pair As KeyValuePair(Of String, Type) In _ListaXsd
+            dt.Columns.Add(pair.Key, pair.Value)
+        Next
+        Return dt
+    End Function
+
+
+
+    Private Sub FillDataTable(ByVal dt As DataTable)
+        ' A Nothing list leaves the table empty, and the report is still exported.
+        If Not _ListaData Is Nothing Then
+            For Each itemData As QuaneRixCR.CrystalReportsAsistant.IObjectable In _ListaData
+                ' Values are matched to columns by position. An array longer than the column count
+                ' throws ArgumentException.
+                dt.Rows.Add(itemData.ToObjectArray)
+            Next
+        End If
+    End Sub
+
+End Class
