@@ -47,9 +47,9 @@ namespace QuaneRix.Application
             {
                 try
                 {
-                    // A trailing backslash is appended: "D:\Catalogs" becomes "D:\Catalogs\". Any
+                    // A trailing separator is appended: "D:\Catalogs" becomes "D:\Catalogs\". Any
                     // error while reading the key gives an empty string.
-                    return _SpaceIni["VelleRel"]["CatalogsDir"] + @"\";
+                    return _SpaceIni["VelleRel"]["CatalogsDir"] + Path.DirectorySeparatorChar;
                 }
                 catch
                 {
@@ -63,7 +63,7 @@ namespace QuaneRix.Application
             {
                 try
                 {
-                    return _SpaceIni["Remote"]["CatalogsDir"] + @"\";
+                    return _SpaceIni["Remote"]["CatalogsDir"] + Path.DirectorySeparatorChar;
                 }
                 catch
                 {
@@ -72,14 +72,14 @@ namespace QuaneRix.Application
             }
         }
         /// <summary>
-        /// Executable folder with a trailing backslash: "C:\Plugin\app.exe" gives "C:\Plugin\".
+        /// Executable folder with a trailing separator: "C:\Plugin\app.exe" gives "C:\Plugin\".
         /// </summary>
         public static string Location
         {
             get
             {
                 string location = string.Empty;
-                location = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) + @"\";
+                location = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) + Path.DirectorySeparatorChar;
                 return location;
             }
         }

@@ -81,7 +81,7 @@ namespace QuaneRix.Application
                     bool reset = false;
                     foreach (var line in lines)
                     {
-                        if (line.Trim() == "section")
+                        if (line.Trim() == "[" + section.Trim('[', ']') + "]")
                         {
                             reset = true;
                         }

@@ -97,6 +97,7 @@ namespace QuaneRix.Utilities
         {
             num_ret = num_ret.Substring(1, num_ret.Length - 1);
         }
+        num_ret = num_ret.Replace("-" + punto_separador_decimal, "-");
         strText = num_ret;
 
         return strText;

@@ -91,11 +91,11 @@ namespace QuaneRix.Utilities
         ~SceneXmlHelper()
         {
             _Cliente = null;
-            if (_Headings.Count > 0)
+            if (_Headings != null && _Headings.Count > 0)
             {
                 _Headings.Clear();
             }
-            if (_Articulos.Count > 0)
+            if (_Articulos != null && _Articulos.Count > 0)
             {
                 _Articulos.Clear();
             }
@@ -363,13 +363,14 @@ namespace QuaneRix.Utilities
             _Cliente.Fax = ValorDeNodoPorNombreEnEscena("CustomerFax");
             _Cliente.Movil = ValorDeNodoPorNombreEnEscena("CustomerTel3");
             _Cliente.Email = ValorDeNodoPorNombreEnEscena("CustomerEmail");
+            _Cliente.CodigoComercial = _CodigoVendedor;
 
             _Cliente.DireccionEntrega.Nombre = ValorDeNodoPorNombreEnEscena("DeliveryName");
             _Cliente.DireccionEntrega.Direccion1 = ValorDeNodoPorNombreEnEscena("DeliveryAddress1");
             _Cliente.DireccionEntrega.Direccion2 = ValorDeNodoPorNombreEnEscena("DeliveryAddress2");
             _Cliente.DireccionEntrega.Direccion3 = ValorDeNodoPorNombreEnEscena("DeliveryAddress3");
             _Cliente.DireccionEntrega.Ciudad = ValorDeNodoPorNombreEnEscena("DeliveryCity");
-            _Cliente.DireccionEntrega.CodigoPostal = ValorDeNodoPorNombreEnEscena("DeliveryCity");
+            _Cliente.DireccionEntrega.CodigoPostal = ValorDeNodoPorNombreEnEscena("DeliveryZipCode");
         }
 
         // Carga headings de escena
