@@ -13,6 +13,7 @@ Public Class CrystalReportHelper
     Private _ListaXsd As New Dictionary(Of String, Type)
     Private _ListaData As List(Of QuaneRixCR.CrystalReportsAsistant.IObjectable)
     Private _Dt As DataTable
+    Private _SubInformes As New List(Of QuaneRixCR.CrystalReportsAsistant.InfoSubReport)
 
 
     Sub New(ByVal dataName As String, ByVal rptPath As String, ByVal exportPath As String, ByVal xsdPath As String, ByVal listaXsd As Dictionary(Of String, String), ByVal listaDatos As IEnumerable(Of QuaneRixCR.CrystalReportsAsistant.IObjectable))
@@ -29,6 +30,14 @@ Public Class CrystalReportHelper
             ' mscorlib need assembly-qualified names.
             _ListaXsd.Add(pair.Key, Type.GetType(pair.Value))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' One report table (the first of each list) with its sub-reports.
+    ''' </summary>
+    Sub New(ByVal dataNames As String(), ByVal rptPath As String, ByVal exportPath As String, ByVal xsdPath As String, ByVal listasXsd As List(Of Dictionary(Of String, String)), ByVal listasDatos As List(Of IEnumerable(Of QuaneRixCR.CrystalReportsAsistant.IObjectable)), ByVal subInformes As List(Of QuaneRixCR.CrystalReportsAsistant.InfoSubReport))
+        Me.New(dataNames(0), rptPath, exportPath, xsdPath, listasXsd(0), listasDatos(0))
+        If subInformes IsNot Nothing Then _SubInformes = subInformes
     End Sub
 
     Public Sub AddParameters(ByVal nombre As String, ByVal valor As Object)
@@ -60,6 +69,34 @@ Public Class CrystalReportHelper
 
             Throw
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Like LoadReportFromDataTable, and each sub-report gets its table (and schema) the same way.
+    ''' </summary>
+    Public Sub LoadReportFromDataTableWithSubReports(ByVal exportar As Boolean)
+        Dim Rpt As New ReportDocument()
+        Rpt.Load(_RptPath)
+        _Dt = XsdGenerate()
+        FillDataTable(_Dt)
+        Rpt.SetDataSource(_Dt)
+
+        For Each subInforme As QuaneRixCR.CrystalReportsAsistant.InfoSubReport In _SubInformes
+            Dim subHelper As New CrystalReportHelper(subInforme.Tablas(0), Nothing, Nothing, subInforme.RutaXsd, subInforme.ListaCampos(0), subInforme.ListaDatos(0))
+            Dim dtSub As DataTable = subHelper.XsdGenerate()
+            subHelper.FillDataTable(dtSub)
+            If String.IsNullOrEmpty(subInforme.Nombre) Then
+                Rpt.Subreports(subInforme.Indice).SetDataSource(dtSub)
+            Else
+                Rpt.Subreports(subInforme.Nombre).SetDataSource(dtSub)
+            End If
+        Next
+
+        For Each p As ParameterField In ParametrosInforme()
+            Rpt.SetParameterValue(p.Name, p.CurrentValues(0))
+        Next
+
+        If exportar Then Rpt.ExportToDisk(ExportFormatType.PortableDocFormat, _ExportPath)
     End Sub
 
     Private Function ParametrosInforme() As ParameterFields

@@ -192,39 +192,39 @@ Public Class ItemDO
     ''' adds 301 and prints "301.00". If Precio is not numeric text, CDbl throws before the total is
     ''' updated.
     ''' </summary>
-    Public Sub RowFromItemDO(row1 As MigraDoc.DocumentObjectModel.Tables.Row, color As MigraDoc.DocumentObjectModel.Color, contador As Integer, ByRef totalExtendedPriceBruto As Double)
+    Public Sub RowFromItemDO(row1 As MigraDocCore.DocumentObjectModel.Tables.Row, color As MigraDocCore.DocumentObjectModel.Color, contador As Integer, ByRef totalExtendedPriceBruto As Double)
         row1.TopPadding = 1.5
 
         row1.Cells(0).Shading.Color = color
-        row1.Cells(0).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(0).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(0).AddParagraph()
 
-        row1.Cells(1).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(1).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(1).AddParagraph(CStr(Me.Cantidad))
 
-        row1.Cells(2).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(2).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(2).AddParagraph(Me.Referencia)
 
-        row1.Cells(3).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(3).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(3).AddParagraph(Me.Codigo)
 
-        row1.Cells(4).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(4).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(4).AddParagraph("")
 
-        row1.Cells(5).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(5).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(5).AddParagraph(Me.Ancho)
 
-        row1.Cells(6).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(6).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(6).AddParagraph(Me.Descripcion)
 
-        row1.Cells(7).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Left
+        row1.Cells(7).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Left
         row1.Cells(7).AddParagraph("")
 
         Dim extendedPriceBruto As Double = Me.Cantidad * Me.PrecioBruto
         Dim extendedPrice As Double = Me.Cantidad * CDbl(Me.Precio)
         totalExtendedPriceBruto = totalExtendedPriceBruto + extendedPriceBruto
 
-        row1.Cells(8).Format.Alignment = MigraDoc.DocumentObjectModel.ParagraphAlignment.Right
+        row1.Cells(8).Format.Alignment = MigraDocCore.DocumentObjectModel.ParagraphAlignment.Right
         ' Rounds to two decimals, using the current culture's decimal separator.
         row1.Cells(8).AddParagraph(extendedPriceBruto.ToString("0.00"))
     End Sub

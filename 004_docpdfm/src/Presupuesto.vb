@@ -1,6 +1,6 @@
-Imports MigraDoc.DocumentObjectModel
-Imports MigraDoc.Rendering
-Imports MigraDoc.DocumentObjectModel.Tables
+Imports MigraDocCore.DocumentObjectModel
+Imports MigraDocCore.Rendering
+Imports MigraDocCore.DocumentObjectModel.Tables
 Imports QuaneRixCR.CrystalReportsAsistant
 Imports System.Xml
 Imports System.Xml.XPath
@@ -108,7 +108,7 @@ Public Class Presupuesto
 		Dim section As Section = Me._PdfDocument.AddSection()
 
 		Dim headerPrimary As HeaderFooter = section.Headers.Primary
-		Dim image As Shapes.Image = headerPrimary.AddImage(GlobalesVariables.GImagenLogo)
+		Dim image As Shapes.Image = headerPrimary.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenLogo))
 		image.Height = "1.5cm"
 		image.LockAspectRatio = True
 		image.RelativeVertical = Shapes.RelativeVertical.Line
@@ -160,12 +160,12 @@ Public Class Presupuesto
 		paragraph.Format.SpaceBefore = "3cm"
 		paragraph.AddFormattedText("DISEÑO", TextFormat.Bold)
 		paragraph.Format.Borders.Width = 0.5
-		paragraph.Format.Borders.Color = MigraDoc.DocumentObjectModel.Colors.Gray
-		paragraph.Format.Shading.Color = MigraDoc.DocumentObjectModel.Colors.Snow
+		paragraph.Format.Borders.Color = MigraDocCore.DocumentObjectModel.Colors.Gray
+		paragraph.Format.Shading.Color = MigraDocCore.DocumentObjectModel.Colors.Snow
 		paragraph.Format.SpaceAfter = "1cm"
 
 
-		Dim imageFromScene As Shapes.Image = section.AddParagraph.AddImage(GlobalesVariables.GImagenFromScene)
+		Dim imageFromScene As Shapes.Image = section.AddParagraph.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenFromScene))
 		imageFromScene.Width = "18cm"
 		imageFromScene.RelativeVertical = Shapes.RelativeVertical.Line
 		imageFromScene.RelativeHorizontal = Shapes.RelativeHorizontal.Margin
@@ -181,8 +181,8 @@ Public Class Presupuesto
 		paragraph.Style = "Reference"
 		paragraph.AddFormattedText("PRESUPUESTO", TextFormat.Bold)
 		paragraph.Format.Borders.Width = 0.5
-		paragraph.Format.Borders.Color = MigraDoc.DocumentObjectModel.Colors.Gray
-		paragraph.Format.Shading.Color = MigraDoc.DocumentObjectModel.Colors.Snow
+		paragraph.Format.Borders.Color = MigraDocCore.DocumentObjectModel.Colors.Gray
+		paragraph.Format.Shading.Color = MigraDocCore.DocumentObjectModel.Colors.Snow
 		paragraph.AddTab()
 		paragraph.AddTab()
 		paragraph.AddDateField("dd.MM.yyyy")
@@ -268,7 +268,7 @@ Public Class Presupuesto
 
 
 		' Draws a box around all 10 columns of the header row only.
-		Me._Table.SetEdge(0, 0, 10, 1, MigraDoc.DocumentObjectModel.Tables.Edge.Box, BorderStyle.[Single], 0.75)
+		Me._Table.SetEdge(0, 0, 10, 1, MigraDocCore.DocumentObjectModel.Tables.Edge.Box, BorderStyle.[Single], 0.75)
 
 
 		' Create the item table

@@ -329,7 +329,7 @@ Public Class frmMain
         'Obtengo la clave cifrada
         claveIni = iniFile.Read("ClaveIni", "DocPdfInternal")
         'Desencripto la clave
-        claveInicialDesencriptada = wrapper.DecryptData(claveIni)
+        If Not String.IsNullOrEmpty(claveIni) Then claveInicialDesencriptada = wrapper.DecryptData(claveIni)
 
         If tbPasswordPre.Text = "" Then
             MessageBox.Show("El campo CONTRASEÑA se encuentra vacío")
@@ -353,7 +353,7 @@ Public Class frmMain
         'Obtengo la clave cifrada
         claveIni = iniFile.Read("ClaveIni", "DocPdfInternal")
         'Desencripto la clave
-        claveInicialDesencriptada = wrapper.DecryptData(claveIni)
+        If Not String.IsNullOrEmpty(claveIni) Then claveInicialDesencriptada = wrapper.DecryptData(claveIni)
 
         If tbPasswordPed.Text = "" Then
             MessageBox.Show("El campo CONTRASEÑA se encuentra vacío")

@@ -1,0 +1,52 @@
+Imports docpdfm.Utils
+
+''' <summary>
+''' Cambio de la contraseña de configuración: se guarda cifrada en [DocPdfInternal] ClaveIni.
+''' </summary>
+Public Class frmChangePassword
+    Inherits Form
+
+    Friend WithEvents lNueva As New Label
+    Friend WithEvents tbNueva As New TextBox
+    Friend WithEvents lRepetir As New Label
+    Friend WithEvents tbRepetir As New TextBox
+    Friend WithEvents btnAceptar As New Button
+    Friend WithEvents btnCancelar As New Button
+
+    Public Sub New()
+        Text = "Cambiar contraseña"
+        FormBorderStyle = FormBorderStyle.FixedDialog
+        StartPosition = FormStartPosition.CenterParent
+        ClientSize = New Size(300, 120)
+        lNueva.SetBounds(12, 15, 110, 20)
+        lNueva.Text = "Nueva contraseña:"
+        tbNueva.SetBounds(128, 12, 160, 20)
+        tbNueva.UseSystemPasswordChar = True
+        lRepetir.SetBounds(12, 45, 110, 20)
+        lRepetir.Text = "Repetir contraseña:"
+        tbRepetir.SetBounds(128, 42, 160, 20)
+        tbRepetir.UseSystemPasswordChar = True
+        btnAceptar.SetBounds(132, 82, 75, 25)
+        btnAceptar.Text = "Aceptar"
+        btnCancelar.SetBounds(213, 82, 75, 25)
+        btnCancelar.Text = "Cancelar"
+        btnCancelar.DialogResult = DialogResult.Cancel
+        AcceptButton = btnAceptar
+        CancelButton = btnCancelar
+        Controls.AddRange({lNueva, tbNueva, lRepetir, tbRepetir, btnAceptar, btnCancelar})
+    End Sub
+
+    Private Sub btnAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAceptar.Click
+        If tbNueva.Text = "" Then
+            MessageBox.Show("El campo CONTRASEÑA se encuentra vacío")
+        ElseIf tbNueva.Text <> tbRepetir.Text Then
+            MessageBox.Show("Las contraseñas no coinciden")
+        Else
+            Dim ini As New IniFile(GlobalesVariables.GIniFile)
+            ini.Write("ClaveIni", CType(ini.Wrapper, Simple3Des).EncryptData(tbNueva.Text), "DocPdfInternal")
+            DialogResult = DialogResult.OK
+            Close()
+        End If
+    End Sub
+
+End Class
