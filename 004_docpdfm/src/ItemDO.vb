@@ -172,6 +172,7 @@ Public Class ItemDO
         Me.Cantidad = reader.GetValueAsDouble(subItem, "Quantity")
         Me.Referencia = subItem.GetAttribute("Reference", "")
         Me.Codigo = subItem.GetAttribute("Code", "")
+        Me.Tipo = Me.Codigo
 
         Me.Ancho = reader.GetValue(subItem, "Dx")
 

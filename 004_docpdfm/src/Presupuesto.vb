@@ -52,6 +52,8 @@ Public Class Presupuesto
 	''' FillContent writes into the frames and tables that CreatePage creates.
 	''' </summary>
 	Public Function CreateDocument() As Document
+		' Las imágenes del documento (logo y diseño) se leen con ImageSharp.
+		If ImageSource.ImageSourceImpl Is Nothing Then ImageSource.ImageSourceImpl = New PdfSharpCore.Utils.ImageSharpImageSource(Of SixLabors.ImageSharp.PixelFormats.Rgba32)()
 		' Create a new MigraDoc document
 		Me._PdfDocument = New Document()
 		Me._PdfDocument.Info.Title = "Presupuesto"
@@ -405,7 +407,7 @@ Public Class Presupuesto
 
 		' Cliente
 		Dim navClienteScene As XPathNavigator = xmlReader.SelectItem("/Scene")
-		Dim customer As String = esceneInsitutil.Cliente.Nombre
+		Dim customer As String = esceneInsitutil.Cliente.Apellidos
 		Dim customerFirstName As String = xmlReader.GetValue(navClienteScene, "CustomerFirstName")
 		Dim customerAddress1 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress1")
 		Dim customerAddress12 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress2")
@@ -761,7 +763,7 @@ Public Class Presupuesto
 				Do While subItemIterator.MoveNext()
 					Dim subIte As ItemDO = New ItemDO
 					subItemsNav = subItemIterator.Current()
-					subIte.ItemDOFromXml(xmlReader, subItemsNav, rectificadoVista, "pre")
+					subIte.ItemDOFromXml(xmlReader, subItemsNav, rectificadoVista, If(_EsPresupuesto, "pre", "ped"))
 					Dim row2 As Row = Me._Table.AddRow()
 					' RowFromItemDO receives modelTotalBruto before this parent item's own line is
 					' added at the end of the loop body. Only the parent line is added to

@@ -1,8 +1,11 @@
 // The host's part, done over the SDK stand-in: loads a scene XML and a catalogue into the host
 // session, then calls what the host would call for the command given.
 //   KdHost <scene.xml> <catalogue|-> <key|-> <command> [arguments]
-//   commands: export <file.xml>   writes the scene as the host exports it
+//   commands: export <file.xml>            writes the scene as the host exports it
+//             docpdfm [design image] [cm]  exports the scene and opens the documents window with
+//                                          the host's Appli (the scene's unit: mm, or cm)
 using System;
+using System.IO;
 using KD.SDK;
 
 class Program
@@ -26,6 +29,15 @@ class Program
             case "export":
                 appli.Scene.FileExportXML(args[4], true);
                 Console.WriteLine("Escena exportada: " + args[4]);
+                return 0;
+            case "docpdfm":
+                string escena = Path.Combine(Path.GetTempPath(), "kdhost-escena.xml");
+                appli.Scene.Unit = args.Length > 5 ? args[5] : "mm";
+                appli.Scene.FileExportXML(escena, true);
+                docpdfm.GlobalesVariables.GIniFile = docpdfm.GlobalesVariables.ExecutablePath + "docpdfm.ini";
+                docpdfm.GlobalesVariables.GxmlFromScene = escena;
+                docpdfm.GlobalesVariables.GImagenFromScene = args.Length > 4 ? args[4] : "";
+                System.Windows.Forms.Application.Run(new docpdfm.frmMain(appli));
                 return 0;
         }
         Console.WriteLine("Comando desconocido: " + args[3]);

@@ -1,5 +1,6 @@
-// Example of the QuaneRix library: reads the sample scene, its setup and suppliers files and an
-// ini file (examples/data, or the folder given as the first argument) and prints what it found.
+// Example of the QuaneRix library: reads the sample scene (examples/data, or the folder given as
+// the first argument), the setup and suppliers files it names and an ini file, and prints what it
+// found. Run from the repository's root, where the scene's file names lead.
 using System;
 using System.IO;
 using QuaneRix;
@@ -22,12 +23,12 @@ class Program
         }
         Console.WriteLine("Volumen muebles {0}, electro {1}", escena.MueblesVolumen, escena.ElectroVolumen);
 
-        var sitios = new SiteXmlHelper(Path.Combine(datos, escena.SetupFullFileName));
+        var sitios = new SiteXmlHelper(escena.SetupFullFileName);
         Seller vendedor = sitios.RecuperarVendedor(escena.CodigoVendedor);
         Site almacen = sitios.RecuperarAlmacen(vendedor.CodigoAlmacen);
         Console.WriteLine("Vendedor: {0} {1}; almacén {2}, {3}", vendedor.Nombre, vendedor.Apellidos, almacen.Empresa, almacen.Direccion.Ciudad);
 
-        var proveedores = new SupplierXmlHelper(Path.Combine(datos, escena.RutaSuppliersFullFileName));
+        var proveedores = new SupplierXmlHelper(escena.RutaSuppliersFullFileName);
         foreach (Supplier proveedor in escena.RecuperarProveedoresEnEscena(proveedores.Proveedores))
             Console.WriteLine("Proveedor en escena: {0} {1} ({2})", proveedor.Identificador, proveedor.Nombre, string.Join(", ", proveedor.Catalogos));
 

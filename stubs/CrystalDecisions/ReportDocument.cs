@@ -40,6 +40,8 @@ namespace CrystalDecisions.CrystalReports.Engine
 
         public void SetParameterValue(string name, object value)
         {
+            if (value is ParameterDiscreteValue)
+                value = ((ParameterDiscreteValue)value).Value;
             _Parametros.RemoveAll(p => p.Key == name);
             _Parametros.Add(new KeyValuePair<string, object>(name, value));
         }

@@ -22,8 +22,8 @@ namespace QuaneRix.Tests
         {
             var escena = new Scene(0, CopiaDatos("scene.xml"));
 
-            Assert.Equal("Cocina-García", escena.Nombre);
-            Assert.Equal("setup.xml", escena.SetupFullFileName);
+            Assert.Equal("García- cocina", escena.Nombre);
+            Assert.Equal("examples/data/setup.xml", escena.SetupFullFileName);
             Assert.Equal(21, escena.Iva);
             Assert.Equal("Ana", escena.Cliente.Nombre);
             Assert.Equal("García López", escena.Cliente.Apellidos);

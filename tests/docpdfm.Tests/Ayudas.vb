@@ -90,3 +90,56 @@ Public Module Programa
     End Sub
 
 End Module
+
+Public Module Informe
+
+    ''' <summary>
+    ''' Copia la escena de ejemplo a una carpeta nueva, con su setup, y la deja como la escena del
+    ''' programa (GxmlFromScene, GImagenFromScene).
+    ''' </summary>
+    Public Function PreparaEscena(Optional ByVal cambia As Func(Of String, String) = Nothing) As String
+        Dim datos As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data")
+        Dim dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(dir)
+        File.Copy(Path.Combine(datos, "setup.xml"), Path.Combine(dir, "setup.xml"))
+        Dim escena As String = File.ReadAllText(Path.Combine(datos, "scene.xml")).Replace("examples/data/setup.xml", Path.Combine(dir, "setup.xml"))
+        If cambia IsNot Nothing Then escena = cambia(escena)
+        GlobalesVariables.GxmlFromScene = Path.Combine(dir, "scene.xml")
+        File.WriteAllText(GlobalesVariables.GxmlFromScene, escena)
+        GlobalesVariables.GImagenFromScene = Path.Combine(datos, "design.png")
+        Return GlobalesVariables.GxmlFromScene
+    End Function
+
+    ''' <summary>
+    ''' Las líneas de texto del PDF que escribe el motor de informes (una por parámetro o fila).
+    ''' </summary>
+    Public Function Lineas(ByVal pdf As String) As List(Of String)
+        Dim resultado As New List(Of String)
+        Dim documento = PdfSharpCore.Pdf.IO.PdfReader.Open(pdf, PdfSharpCore.Pdf.IO.PdfDocumentOpenMode.ReadOnly)
+        For Each pagina In documento.Pages
+            Textos(PdfSharpCore.Pdf.Content.ContentReader.ReadContent(pagina), resultado)
+        Next
+        Return resultado
+    End Function
+
+    Private Sub Textos(ByVal objetos As PdfSharpCore.Pdf.Content.Objects.CSequence, ByVal lineas As List(Of String))
+        For Each objeto In objetos
+            Dim op = TryCast(objeto, PdfSharpCore.Pdf.Content.Objects.COperator)
+            If op IsNot Nothing AndAlso op.OpCode.Name = "Tj" Then
+                lineas.Add(CType(op.Operands(0), PdfSharpCore.Pdf.Content.Objects.CString).Value)
+            ElseIf TypeOf objeto Is PdfSharpCore.Pdf.Content.Objects.CSequence Then
+                Textos(CType(objeto, PdfSharpCore.Pdf.Content.Objects.CSequence), lineas)
+            End If
+        Next
+    End Sub
+
+    Public Function Parametro(ByVal lineas As List(Of String), ByVal nombre As String) As String
+        Dim linea = lineas.Single(Function(l) l.StartsWith("Parámetro " + nombre + " = "))
+        Return linea.Substring(("Parámetro " + nombre + " = ").Length)
+    End Function
+
+    Public Function Filas(ByVal lineas As List(Of String), ByVal tabla As String) As List(Of String())
+        Return lineas.Where(Function(l) l.StartsWith("Fila " + tabla + ": ")).Select(Function(l) l.Substring(("Fila " + tabla + ": ").Length).Split({" | "}, StringSplitOptions.None)).ToList()
+    End Function
+
+End Module
