@@ -18,7 +18,7 @@ namespace KD.SDK
             TUNOPRECIO = 5, TId_ElementData = 5,
             TId_Accessory = 6,
             Resources = 7,
-            MODELO = 10, MODELO_FAMILIA = 11, MODELO_ACABADO = 12, MODELO_REFERENCIA = 13,
+            MODELO = 10, MODELO_FAMILIA = 11, MODELO_ACABADO = 12, MATERIAL = 12, MODELO_REFERENCIA = 13,
             TIPOACABADO = 14, PERFIL = 15, ACABADO = 16, GLOBAL = 17, FORJA = 18,
             Familias = 20, TypeIdFamilia = 20,
             FamiliasAcabados = 21, FAMILIA_ACABADO = 21,
@@ -27,13 +27,13 @@ namespace KD.SDK
             TableIdEntity2d = 30,
             TableIdEntity3d = 31, T_3DENTITIES = 31,
             T_3DCODES = 32, TPRIMITIVA = 32,
-            Textures = 40, T_TEXTURES = 40, table_materials = 40, MATERIAL = 40
+            Textures = 40, T_TEXTURES = 40, table_materials = 40
         }
 
         public enum AutocabinetsTableIds
         {
             eFamiliasAcabados = TableId.FamiliasAcabados,
-            eRelBloqueAcabado = TableId.BLOQUE_ACABADO
+            eRelBloqueAcabado = TableId.FAMILIA_TIPO_ACABADO
         }
 
         public enum InfoId

@@ -281,7 +281,7 @@ namespace MelbeRo.MobiScriptHelper
         public void ReadByName(string referencia)
         {
             // The rank found by name is passed as the line, with rank -1, as Read expects.
-            int rank = LineRank(referencia);
+            int rank = ReadLineRankByName(referencia);
             Read(-1, rank, false);
         }
 

@@ -280,6 +280,21 @@ namespace MelbeRo.MobiScriptHelper
         /// total passes the article rank. Example: counts 3 and 4 give totals 3 then 7, so rank 5
         /// lands in the second block.
         /// </summary>
+        /// <summary>
+        /// True cuando el código del bloque es de un especial de ese tipo: el código hasta su primer
+        /// "_", y como mucho sus tres primeras letras, es el tipo ("NL_T" es de tipo "NL", "NLRT" de
+        /// "NLR").
+        /// </summary>
+        public bool BloqueCheckTipoEspecial(string especial)
+        {
+            string tipo = this._Codigo ?? "";
+            if (tipo.Contains("_"))
+            {
+                tipo = tipo.Substring(0, tipo.IndexOf("_"));
+            }
+            return (tipo.Length > 3 ? tipo.Substring(0, 3) : tipo) == especial;
+        }
+
         public void LoadFromArticleRank(int rank)
         {
             // Section count of the files table; the loop reads each section's block count from its

@@ -266,16 +266,16 @@ namespace MelbeRo.MobiScriptHelper
 
             // SOLO_REF_CATALOGO goes on even with no matching article and uses the raw catalog
             // reference. DESC_CORTA and DESC_LARGA need an article here.
-            if (articulo != null ||  this._Opciones.TipoCargaDescripcion == CatalogoOpcionesTraduccion.TIPO_CARGA_SOLO_REF_CATALOGO)
+            if (articulo != null ||  this.Opciones.TipoCargaDescripcion == CatalogoOpcionesTraduccion.TIPO_CARGA_SOLO_REF_CATALOGO)
             {
-                switch (this._Opciones.TipoCargaDescripcion)
+                switch (this.Opciones.TipoCargaDescripcion)
                 {
                     case CatalogoOpcionesTraduccion.TIPO_CARGA_DESC_REFERENCIA:
                     case CatalogoOpcionesTraduccion.TIPO_CARGA_SOLO_REF_CATALOGO:
                         descripcionCortaEstablecer = articulo == null ? referencia :  articulo.Referencia.Replace("_", "-");
                         if (descripcionCortaEstablecer.EndsWith("-"))
                         {
-                            descripcionCortaEstablecer.Replace("-", "");
+                            descripcionCortaEstablecer = descripcionCortaEstablecer.Replace("-", "");
                         }
                         if (numNbBlockTable > 1)
                         {
@@ -392,11 +392,11 @@ namespace MelbeRo.MobiScriptHelper
                         }
                         // With a long description present, only the REFERENCIA mode goes on to set
                         // the short label.
-                        if (!String.IsNullOrEmpty(descripcion) && this._Opciones.TipoCargaDescripcion != CatalogoOpcionesTraduccion.TIPO_CARGA_DESC_REFERENCIA)
+                        if (!String.IsNullOrEmpty(descripcion) && this.Opciones.TipoCargaDescripcion != CatalogoOpcionesTraduccion.TIPO_CARGA_DESC_REFERENCIA)
                         {
                             break;
                         }
-                        switch (this._Opciones.TipoCargaDescripcion)
+                        switch (this.Opciones.TipoCargaDescripcion)
                         {
                             case CatalogoOpcionesTraduccion.TIPO_CARGA_NO_ESTABLECER:
                                 break;

@@ -100,7 +100,7 @@ namespace MelbeRo.MobiScriptHelper
         /// </summary>
         public bool WriteByReferencia(int rank, int line)
         {
-            _Parent.Rank = LineRank(_Referencia, rank, line, false);
+            _Parent.Rank = LineRank(_Referencia, rank, line);
             if(_Parent.Rank <= 0)
             {
                 if(ReadColumnString(rank, line, 0) != _Referencia)

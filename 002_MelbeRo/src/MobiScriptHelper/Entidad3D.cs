@@ -72,7 +72,6 @@ namespace MelbeRo.MobiScriptHelper
         }
 
 
-        public int Rank { get; set; }
         public string Referencia { get { return _Referencia; } set { _Referencia = value; } }
         public int Ancho { get { return _Ancho; } set { _Ancho = value; } }
         public int Profundidad { get { return _Profundidad; } set { _Profundidad = value; } }

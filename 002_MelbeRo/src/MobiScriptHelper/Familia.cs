@@ -205,7 +205,7 @@ namespace MelbeRo.MobiScriptHelper
                 }
 
                 FamiliaTipoAcabado o = new FamiliaTipoAcabado(this._TiposAcabado);
-                o.Read(rank, line);
+                o.Read(rank, line + i);
                 // Each block loads its finishes using this family's Nb as the count.
                 o.CargaAcabados(rank, line, this.Nb);
 
@@ -504,7 +504,7 @@ namespace MelbeRo.MobiScriptHelper
 
         public int Delete(int rank= -1, int line=-1)
         {
-            return this.Delete(rank, line);
+            return this.DeleteLine(rank, line);
         }
     }
 

@@ -529,22 +529,22 @@ namespace MelbeRo.MobiScriptHelper
 
         public bool WriteHilo(int value, int rank, int line)
         {
-            return WriteColumnInt(value, rank, line, 20);
+            return WriteColumnInt(value, rank, line, 19);
         }
 
         public bool WriteTipoAcabado1(int value, int rank, int line)
         {
-            return WriteColumnInt(value, rank, line, 21);
+            return WriteColumnInt(value, rank, line, 20);
         }
 
         public bool WriteTipoAcabado2(int value, int rank, int line)
         {
-            return WriteColumnInt(value, rank, line, 22);
+            return WriteColumnInt(value, rank, line, 21);
         }
 
         public bool WriteTipoAcabado3(int value, int rank, int line)
         {
-            return WriteColumnInt(value, rank, line, 23);
+            return WriteColumnInt(value, rank, line, 22);
         }
 
         /// <summary>
@@ -633,10 +633,11 @@ namespace MelbeRo.MobiScriptHelper
 
 
         /// <summary>
-        /// This overload does nothing.
+        /// Carga todos los tipos de acabado de la tabla desde esa posición.
         /// </summary>
         public void CargaTiposAcabados(int rank = -1, int line = -2)
         {
+            CargaTiposAcabados(rank, line, NFamiliasTiposAcabado);
         }
 
         /// <summary>

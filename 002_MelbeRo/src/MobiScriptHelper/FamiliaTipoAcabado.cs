@@ -1,5 +1,5 @@
 using KD.SDK;
-using KD.SDK.CatalogEnum;
+using static KD.SDK.CatalogEnum;
 
 namespace MelbeRo.MobiScriptHelper
 {

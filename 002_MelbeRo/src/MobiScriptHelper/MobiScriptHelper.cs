@@ -158,6 +158,7 @@ namespace MelbeRo.MobiScriptHelper
         {
             _Modelo = ReadModelo(rank, line);
             _Cod = ReadCod(rank, line);
+            _Codigo = ReadColumnString(rank, line, 2);
             _Referencia = ReadReferencia(rank, line);
             _Colorido1 = ReadColorido1(rank, line);
             _Colorido2 = ReadColorido2(rank, line);
@@ -184,7 +185,7 @@ namespace MelbeRo.MobiScriptHelper
         
         public string ReadReferencia(int rank, int line)
         {
-            return ReadColumnString(rank, line, 1);
+            return ReadColumnString(rank, line, 3);
         }
 
         public int ReadColorido1(int rank, int line)
@@ -510,6 +511,10 @@ namespace MelbeRo.MobiScriptHelper
             if (rank < 0) nb = NModelosTiposAcabado;
             for (int i = 0; i < nb; i++)
             {
+                ModeloTipoAcabado modTipoAcabado = new ModeloTipoAcabado(this);
+                modTipoAcabado.Read(rank, i);
+                modTipoAcabado.Rank = rank < 0 ? _Catalog.TableGetClusterRankFromLineRank(TableId.TIPOACABADO, i) : rank;
+                Add(modTipoAcabado);
             }
         }
 

@@ -1,5 +1,5 @@
 using KD.SDK;
-using KD.SDK.CatalogEnum;
+using static KD.SDK.CatalogEnum;
 using System.Collections.Generic;
 
 namespace MelbeRo.MobiScriptHelper
@@ -85,9 +85,8 @@ namespace MelbeRo.MobiScriptHelper
             for (int j = 0; j < nEntidades; j++)
             {
                 Entidad2D entidad2D = new Entidad2D(_Entidades2D);
-                // Each entity is read but never added to _Entidades2D in the code shown, so the
-                // collection stays empty.
                 entidad2D.Read(rank, j);
+                _Entidades2D.Add(entidad2D);
             }
         }
 

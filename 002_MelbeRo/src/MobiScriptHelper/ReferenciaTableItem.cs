@@ -1,6 +1,6 @@
 using KD;
 using KD.SDK;
-using KD.SDK.CatalogEnum;
+using static KD.SDK.CatalogEnum;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;

@@ -18,7 +18,7 @@ namespace MelbeRo.MobiScriptHelper
 
         private TablaBloques _TablaBloques;
 
-        public TablaArticulos( Appli appli, string ficheroCatalogo, string claveCatalogo, Bloque parent )
+        public TablaArticulos( Appli appli, string ficheroCatalogo, string claveCatalogo, Bloque parent = null )
         {
             _Appli          = appli;
             _Catalog        = _Appli.Catalog;

@@ -142,7 +142,14 @@ namespace MelbeRo.MobiScriptHelper
                 familia.WriteByReferencia(this.Rank, 0);
                 foreach (FamiliaTipoAcabado tipoacabado in familia.TiposAcabado)
                 {
-
+                    // Cada tipo de acabado vuelve a la línea de la que Familia.CargaTiposAcabados lo lee.
+                    int linea = familia.TiposAcabado.IndexOf(tipoacabado);
+                    tipoacabado.WriteReferencia(familia.Rank, linea);
+                    tipoacabado.WriteNum(familia.Rank, linea);
+                    tipoacabado.WriteSeleccion(familia.Rank, linea);
+                    tipoacabado.WriteEnlazadas(familia.Rank, linea);
+                    tipoacabado.WriteCodAcabadoRef(familia.Rank, linea);
+                    tipoacabado.WriteNBloques(familia.Rank, linea);
                 }
 
             }

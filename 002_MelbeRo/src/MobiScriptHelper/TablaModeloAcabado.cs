@@ -73,7 +73,7 @@ namespace MelbeRo.MobiScriptHelper
             for (int j = 0; j < nModelosAcabados; j++)
             {
                 ModeloAcabado ma = new ModeloAcabado(this);
-                ma.Read(0, j);
+                ma.Read(-1, j);
                 // Row 0 is given cluster 0 without a catalogue call; every later row asks the
                 // catalogue for its cluster.
                 if (j > 0)

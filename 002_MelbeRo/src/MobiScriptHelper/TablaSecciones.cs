@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
 using KD.SDK;
-using KD.SDK.CatalogEnum;
+using static KD.SDK.CatalogEnum;
 
 namespace MelbeRo.MobiScriptHelper
 {

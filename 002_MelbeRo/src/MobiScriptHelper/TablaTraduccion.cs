@@ -34,7 +34,42 @@ namespace MelbeRo.MobiScriptHelper
             if (!String.IsNullOrEmpty(this._Fichero))
             {
                 this._Idiomas = new List<string>();
+                Carga(colReferencia, idiomaEnCabecera);
             }
+        }
+
+        /// <summary>
+        /// Lee el fichero de traducciones (texto separado por tabuladores). Con el idioma en la
+        /// cabecera, la primera fila da el idioma de cada columna y cada fila siguiente la referencia
+        /// (en colReferencia) y sus textos; si no, cada fila es referencia, idioma y texto, a partir
+        /// de colReferencia.
+        /// </summary>
+        private void Carga(int colReferencia, bool idiomaEnCabecera)
+        {
+            if (!System.IO.File.Exists(this._Fichero))
+                return;
+            string[] lineas = System.IO.File.ReadAllLines(this._Fichero);
+            string[] cabecera = idiomaEnCabecera && lineas.Length > 0 ? lineas[0].Split('\t') : null;
+            foreach (string linea in lineas.Skip(idiomaEnCabecera ? 1 : 0).Where(x => x.Trim() != ""))
+            {
+                string[] campos = linea.Split('\t');
+                if (campos.Length <= colReferencia)
+                    continue;
+                TablaTraduccionTexto texto = this.FirstOrDefault(x => x.Referencia == campos[colReferencia]);
+                if (texto == null)
+                {
+                    texto = new TablaTraduccionTexto(this) { Referencia = campos[colReferencia] };
+                    this.Add(texto);
+                }
+                for (int c = 0; c < campos.Length; c++)
+                {
+                    if (cabecera != null && c != colReferencia && c < cabecera.Length)
+                        texto.Textos[cabecera[c]] = campos[c];
+                    else if (cabecera == null && c == colReferencia + 2)
+                        texto.Textos[campos[c - 1]] = campos[c];
+                }
+            }
+            this._Idiomas.AddRange(this.SelectMany(x => x.Textos.Keys).Distinct());
         }
 
         /// <summary>

@@ -25,7 +25,7 @@ namespace MelbeRo.Utils {
             string[] values = lineaStr.Split( new string[] { separador }, options );
             // An index past the end, or a negative one, gives an empty string rather than
             // throwing; with the default options empty fields keep their positions.
-            if ( values.Count() > indiceSplit )
+            if ( indiceSplit >= 0 && values.Count() > indiceSplit )
             {
                 return values[indiceSplit];
             }

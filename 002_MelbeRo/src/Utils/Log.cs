@@ -20,7 +20,7 @@ namespace MelbeRo.Utils
         public Log( string fichero )
         {
             _Fichero    = fichero;
-            FileInfo file = new FileInfo( fichero );
+            FileInfo file = string.IsNullOrEmpty( fichero ) ? null : new FileInfo( fichero );
 
             // With a null or empty path no file is touched and the line list stays null, so
             // EscribirEnLog would throw.

@@ -584,7 +584,7 @@ namespace MelbeRo.Utils
             string[] separatedVar = script.Split( new string[] { variable }, StringSplitOptions.RemoveEmptyEntries );
 
             string nuevoScript = string.Empty;
-            int index = 0;
+            int index = -1;
             string textValor = string.Empty;
 
             for ( int i = 0; i < separatedVar.Count(); i++ )
@@ -839,7 +839,7 @@ namespace MelbeRo.Utils
                 }
                 else
                 {
-                    valueProperty = _BlockCode;
+                    valueProperty = _BlockCode ?? _Elem;
                 }
 
                 return valueProperty;

@@ -1,0 +1,173 @@
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using KD.SDK;
+using MelbeRo.MobiScriptHelper;
+using MelbeRo.Utils;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace MelbeRo.Tests
+{
+    public class CatalogoTests
+    {
+        private readonly Appli _Appli = new Appli();
+        private readonly string _Fichero;
+
+        // The host has the catalogue open, as it has when the library runs inside it.
+        public CatalogoTests()
+        {
+            _Fichero = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".cat");
+            File.Copy(Path.Combine("data", "cocina.cat"), _Fichero);
+            Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
+        }
+
+        private TablaSecciones Secciones(bool precios = false)
+        {
+            var secciones = new TablaSecciones(_Appli, _Fichero, "");
+            secciones.LoadSecciones(precios);
+            return secciones;
+        }
+
+        [Fact]
+        public void CargaSeccionesBloquesYArticulos()
+        {
+            var secciones = Secciones();
+            Assert.Equal(new[] { "BAS", "ALT" }, secciones.Select(s => s.Codigo));
+            Assert.Equal(new[] { "BAJ", "BAJ2" }, secciones[0].Bloques.Select(b => b.Codigo));
+            Assert.Equal(new[] { "B60", "B45" }, secciones[0].Bloques[0].Articulos.Select(a => a.Referencia));
+            Articulo a40 = secciones[1].Bloques[0].Articulos[0];
+            Assert.Equal(new[] { 400, 330, 700 }, new[] { a40.Ancho, a40.Profundidad, a40.Altura });
+
+            var articulo = new Articulo(new TablaArticulos(_Appli, _Fichero, ""));
+            articulo.ReadByName("B90");
+            Assert.Equal("12", articulo.Codigo);
+            Assert.Equal("BAJ2", articulo.BloquePadre.Codigo);
+        }
+
+        [Fact]
+        public void LeePreciosPorGrupo()
+        {
+            Articulo b60 = Secciones(true)[0].Bloques[0].Articulos[0];
+            var grupos = b60.ArticuloPrecio.ListaArticuloPrecioGrupo;
+            Assert.Equal(new[] { "Grupo 1", "Grupo 2", "Grupo 3" }, grupos.Select(g => g.ColumnTitle));
+            Assert.Equal(new[] { "150.5", "160", "172" }, grupos.Select(g => g.Price));
+            Assert.Equal("P60", b60.ReferenciasList[1]);
+        }
+
+        [Fact]
+        public void EscribeBorraYGuarda()
+        {
+            var secciones = Secciones();
+            secciones.AddWrite("COL", "Columnas", 0);
+            Assert.True(secciones[0].Bloques[0].Articulos[0].WriteAncho(610, -1, 0));
+            var articulo = new Articulo(new TablaArticulos(_Appli, _Fichero, ""));
+            Assert.Equal(1, articulo.DeleteLineByReference("B45"));
+            Assert.True(articulo.Save());
+
+            Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
+            Assert.Equal(3, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.T_GROUPS));
+            Assert.True(_Appli.Catalog.TableGetLineRankFromCode(CatalogEnum.TableId.T_GROUPS, -1, 0, "COL") >= 0);
+            Assert.Equal("610", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Article, -1, 0, 2));
+            Assert.Equal(-1, _Appli.Catalog.TableGetLineRankFromName(CatalogEnum.TableId.Article, -1, 0, "B45"));
+        }
+
+        [Fact]
+        public void ModelosConSusAcabadosTiposYPerfiles()
+        {
+            var modelos = new TablaModelos(_Appli, _Fichero, "");
+            modelos.Carga(true);
+            Modelo alba = modelos.First(m => m.Codigo == "ALB");
+            Assert.Equal(new[] { "F01 Blanco", "F02 Roble" }, modelos.AcabadosModelo(alba.Rank).Select(a => a.Codigo + " " + a.Referencia));
+            Assert.Single(modelos.TiposAcabadosModelo(alba.Rank));
+            alba.CargaEntidades();
+            Assert.Equal(2, alba.Entidades2D.Count);
+
+            var tipos = new TablaModelosTipoAcabado(_Appli, _Fichero, "");
+            tipos.Carga(-1, 0);
+            Assert.Equal(new[] { 0, 1 }, tipos.Select(t => t.Rank));
+        }
+
+        [Fact]
+        public void FamiliasConSusTiposDeAcabadoYAcabados()
+        {
+            var familias = new TablaFamilias(_Appli, _Fichero, "");
+            familias.Carga();
+            Familia familia = familias.Single();
+            Assert.Equal(new[] { "Frente liso", "Tirador" }, familia.TiposAcabado.Select(t => t.Referencia));
+            Assert.Equal("F01", familia.TiposAcabado[0].FamiliaAcabados[0].Codigo);
+
+            familia.TiposAcabado[1].Referencia = "Tirador gola";
+            familias.WriteAll();
+            Assert.Equal("Tirador gola", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.FAMILIA_TIPO_ACABADO, -1, 1, 1));
+
+            var tiposAcabado = new TablaFamiliaTiposAcabado(_Appli, _Fichero, "");
+            tiposAcabado.CargaTiposAcabados(-1, 0);
+            Assert.Equal(2, tiposAcabado.Count);
+        }
+
+        [Fact]
+        public void Entidades3DConPrimitivasYTexturas()
+        {
+            var entidades = new TablaEntidades3D(_Appli, _Fichero, "");
+            entidades.Carga(true);
+            Assert.Equal(new[] { 1, 2 }, entidades.Select(e => e.Primitivas3D.Count));
+            Assert.Equal(new[] { "TEX1", "TEX2" }, new TablaTexturas(_Appli, _Fichero, "", true).Select(t => t.Referencia));
+        }
+
+        [Fact]
+        public void TraduceLasDescripcionesConLaTabla()
+        {
+            var dico = new MelbeRo.MobiScriptHelper.Dico(_Appli, new TablaArticulos(_Appli, _Fichero, ""), "EN", _Fichero,
+                Path.Combine(Path.GetTempPath(), "dico.log"), Path.Combine("data", "traducciones.txt"), new List<string>());
+            Assert.Equal(new[] { "EN", "FR" }, dico.TablaTraduccion.Idiomas);
+            dico.Traducir(1);
+            _Appli.Catalog.FileLoad(_Fichero, "");
+            Assert.Equal("Base unit", _Appli.Catalog.DicoGetStringFromKey("Mueble bajo de una puerta", "EN"));
+        }
+
+        [Fact]
+        public void BloquesDeUnTipoDeEspecial()
+        {
+            var bloque = new Bloque("NL_BAJ", "", "", 1, "0", 0, "0", "", "", new TablaBloques(_Appli, _Fichero, ""));
+            Assert.True(bloque.BloqueCheckTipoEspecial("NL"));
+            Assert.False(bloque.BloqueCheckTipoEspecial("N"));
+            bloque.Codigo = "NLRBAJ";
+            Assert.True(bloque.BloqueCheckTipoEspecial("NLR"));
+        }
+    }
+
+    public class UtilidadesTests
+    {
+        [Fact]
+        public void ParseaYEditaElScript()
+        {
+            var script = new ScriptParser("BAJ(W=600,P=580) &ZOC");
+            Assert.Equal("BAJ(W=600,P=580)", script.Principal);
+            Assert.Equal(new[] { "BAJ(W=600,P=580)", "&ZOC" }, script.ScriptElems.Select(e => e.Script));
+            Assert.Equal("BAJ(W=600,P=580,H=720) &ZOC", script.AddParam("H", "720"));
+        }
+
+        [Fact]
+        public void EstablecerUnaVariableAusenteDejaElScript()
+        {
+            var script = new ScriptParser("BAJ(W=600)");
+            Assert.Equal("BAJ(W=600) @VAR(\"ANCHO\"=\"600\")", script.EstablecerValorVariable("BAJ(W=600) @VAR(\"ANCHO\"=\"600\")", "FONDO", "580"));
+        }
+
+        [Fact]
+        public void MySplitConIndiceFueraDeRango()
+        {
+            Assert.Equal("b", "a;b".MySplit(1));
+            Assert.Equal("", "a;b".MySplit(2));
+            Assert.Equal("", "a;b".MySplit(-1));
+        }
+
+        [Fact]
+        public void LogSinFichero()
+        {
+            new Log("");
+        }
+    }
+}
