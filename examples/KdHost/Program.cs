@@ -4,6 +4,8 @@
 //   commands: export <file.xml>            writes the scene as the host exports it
 //             docpdfm [design image] [cm]  exports the scene and opens the documents window with
 //                                          the host's Appli (the scene's unit: mm, or cm)
+//             encastre|diagonal|viga <id>  the plug-in's measuring dialog on that block
+//             claves | traducir            the plug-in's catalogue-keys and translation dialogs
 using System;
 using System.IO;
 using KD.SDK;
@@ -40,7 +42,33 @@ class Program
                 System.Windows.Forms.Application.Run(new docpdfm.frmMain(appli));
                 return 0;
         }
+        if (args.Length > 4 && int.TryParse(args[4], out int activo))
+            appli.Scene.SetActiveObject(activo);
+        var plugin = new BriroNia.Plugin(appli);
+        switch (args[3])
+        {
+            case "encastre":
+                return Resultado(plugin.MedidasEncastre(0), appli);
+            case "diagonal":
+                return Resultado(plugin.MedidasDiagonal(0), appli);
+            case "viga":
+                return Resultado(plugin.MedidasViga(0), appli);
+            case "claves":
+                plugin.Claves(0);
+                return 0;
+            case "traducir":
+                plugin.Traducir(0);
+                return 0;
+        }
         Console.WriteLine("Comando desconocido: " + args[3]);
         return 1;
+    }
+
+    static int Resultado(bool guardado, Appli appli)
+    {
+        int id = appli.Scene.GetActiveObject();
+        Console.WriteLine(guardado ? "Descripción del bloque {0}:\n{1}" : "Sin cambios en el bloque {0}", id,
+            appli.Scene.ObjectGetInfo(id, SceneEnum.ObjectInfo.OI_CUSTOM_STRING10));
+        return 0;
     }
 }

@@ -13,7 +13,7 @@ namespace KD.SDK
             public Scene Scene = new Scene();
             public Catalog Catalog = new Catalog();
             public Dico Dico = new Dico();
-            public string Idioma = "ES";
+            public string Idioma = "ESP";
             public Dictionary<string, Catalog> Catalogos = new Dictionary<string, Catalog>();
         }
 

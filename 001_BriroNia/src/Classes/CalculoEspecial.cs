@@ -61,6 +61,8 @@ namespace BriroNia.Classes
             ADD_CAJEO_DERECHO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_DERECHO_INT], _Appli.GetLanguage());
             ADD_CAJEO_IZQUIERDO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_IZQUIERDO_INT], _Appli.GetLanguage());
             ADD_CAJEO_CENTRAL = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_CENTRAL_INT], _Appli.GetLanguage());
+            ADD_CHAFLAN_DERECHO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CHAFLAN_DERECHO_INT], _Appli.GetLanguage());
+            ADD_CHAFLAN_IZQUIERDO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CHAFLAN_IZQUIERDO_INT], _Appli.GetLanguage());
         }
         #endregion
         #region PROPIEDADES PRIVADAS
@@ -848,6 +850,39 @@ namespace BriroNia.Classes
             LENC = System.Convert.ToInt32(ObtenerDimension(descripcion, ladoEnc));
             LIZQ = System.Convert.ToInt32(ObtenerDimension(descripcion, ladoIzq));
             PENC = System.Convert.ToInt32(ObtenerDimension(descripcion, fondoEnc));
+        }
+
+        /// <summary>
+        /// Guarda las medidas de la viga en la descripción del bloque, tras su descripción de
+        /// catálogo: alto y fondo, y la distancia cuando la viga es central (posición 1).
+        /// </summary>
+        public static void EstablecerDescripcionViga(KD.SDK.Appli appli, int idComp, int l, int p, int dt, int posicion)
+        {
+            appli.Scene.ObjectRestoreDescription(idComp);
+            string descripcion = appli.Scene.ObjectGetInfo(idComp, KD.SDK.SceneEnum.ObjectInfo.OI_CUSTOM_STRING10)
+                + Environment.NewLine + EtiquetaViga(" - Alto: ") + l + Environment.NewLine + EtiquetaViga(" - Fondo: ") + p;
+            if (posicion == 1)
+            {
+                descripcion += Environment.NewLine + EtiquetaViga(" - Distancia: ") + dt;
+            }
+            appli.Scene.ObjectSetInfo(idComp, descripcion, KD.SDK.SceneEnum.ObjectInfo.OI_CUSTOM_STRING10);
+        }
+
+        /// <summary>
+        /// Lee las medidas que guarda EstablecerDescripcionViga; 0 las que faltan, y la distancia
+        /// solo para la posición central.
+        /// </summary>
+        public static void ObtenerMedidasDesdeDescripcionViga(KD.SDK.Appli appli, int idComp, out int l, out int p, out int dt, int posicion)
+        {
+            string descripcion = appli.Scene.ObjectGetInfo(idComp, KD.SDK.SceneEnum.ObjectInfo.OI_CUSTOM_STRING10);
+            l = Math.Max(0, System.Convert.ToInt32(ObtenerDimension(descripcion, EtiquetaViga(" - Alto: "))));
+            p = Math.Max(0, System.Convert.ToInt32(ObtenerDimension(descripcion, EtiquetaViga(" - Fondo: "))));
+            dt = posicion == 1 ? Math.Max(0, System.Convert.ToInt32(ObtenerDimension(descripcion, EtiquetaViga(" - Distancia: ")))) : 0;
+        }
+
+        private static string EtiquetaViga(string etiqueta)
+        {
+            return Plugin.Traduce == null ? etiqueta : Plugin.Traduce.TraduceText(etiqueta);
         }
 
         public static void EstablecerDescripcionDiagonal(KD.SDK.Appli appli, int idComp

@@ -5,6 +5,8 @@ using System.Runtime.CompilerServices;
 using BriroNia.Classes;
 using BriroNia.Utils;
 using KD.SDK;
+using static KD.SDK.CatalogEnum;
+using static KD.SDK.SceneEnum;
 
 namespace BriroNia.Classes
 {

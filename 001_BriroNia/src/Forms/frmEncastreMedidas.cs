@@ -106,7 +106,7 @@ namespace BriroNia.Forms
             this.cbTipoDeCajeo.SelectedIndex = 0;
             this.cbTipoDeCasco.SelectedIndex = 0;
             nombreScript = _Scene.ObjectGetScript(_IdObject);
-            string codigoObjetoArmario = _Scene.ObjectGetInfo(_IdCajeo, KD.SDK.SceneEnum.ObjectInfo.OI_KEYREF);
+            string codigoObjetoArmario = _Scene.ObjectGetInfo(_IdCajeo, KD.SDK.SceneEnum.ObjectInfo.OI_CUSTOM_STRING10);
 
             bool esRincon = CapituloEspecial.DetectaTipoDeCascoRincon(nombreScript);
             string tipoCajeo = CapituloEspecial.DetectaTipoDeCajeo(codigoObjetoArmario);

@@ -26,9 +26,9 @@ namespace BriroNia.Forms
         public frmTranslator(KD.SDK.Appli appli, int callParams = -1)
         {
             InitializeComponent();
-            _Languages = BriroNia.Utils.Config.Languages;
             _CallParams = callParams;
             _Trans = new BriroNia.Utils.Translations("ESP", null, BriroNia.Utils.Config.PathTranslation);
+            _Languages = BriroNia.Utils.Config.Languages;
             _Appli = appli;
         }
 

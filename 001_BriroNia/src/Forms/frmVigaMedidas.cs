@@ -216,11 +216,12 @@ namespace BriroNia.Forms
 
         private void CargaControlTipoDeCasco()
         {
-            // Only the superior and central fields are reset here. The getters then use the last
-            // field that is still set.
+            // The three fields are reset here, so the getters read the control of the position
+            // chosen.
             pCargadorControlMedidasImagen.Controls.Clear();
             _CntrlVigaSuperior = null;
             _CntrlVigaCentral = null;
+            _CntrlVigaInferior = null;
 
             switch (cbPosicionViga.SelectedIndex)
             {
@@ -236,13 +237,13 @@ namespace BriroNia.Forms
                     _CntrlVigaCentral = new ucMedidasVigaCentral(_ProfundidadMueble, _AlturaMueble, _Appli);
                     pCargadorControlMedidasImagen.Controls.Add(_CntrlVigaCentral);
                     _CntrlVigaCentral.Location = Extensions.CenterControlInPanel(pCargadorControlMedidasImagen, _CntrlVigaCentral);                                        
-                    _CntrlVigaCentral.EstablecerDimensiones(dt: DT, p: P, l: L);                    
+                    _CntrlVigaCentral.EstablecerDimensiones(DT, P, L);                    
                     break;
                 case 2: //ucMedidasVigaInferior
                     _CntrlVigaInferior = new ucMedidasVigaInferior(_ProfundidadMueble, _AlturaMueble, _Appli);
                     pCargadorControlMedidasImagen.Controls.Add(_CntrlVigaInferior);                    
                     _CntrlVigaInferior.Location = Extensions.CenterControlInPanel(pCargadorControlMedidasImagen, _CntrlVigaInferior);                    
-                    _CntrlVigaInferior.EstablecerDimensiones(dt: 0, p: P, l: L);
+                    _CntrlVigaInferior.EstablecerDimensiones(0, P, L);
                     break;
                 default:
                     break;

@@ -215,7 +215,7 @@ namespace BriroNia.Utils
             }
             for (int i = 1; i < lineas.Count; i++)
             {
-                string[] textos = lineas[i].Split(new string[] { "\";\"" }, StringSplitOptions.RemoveEmptyEntries);
+                string[] textos = lineas[i].Split(new string[] { "\";\"" }, StringSplitOptions.None);
                 RellenaTabla(textos);
             }
 
@@ -241,6 +241,20 @@ namespace BriroNia.Utils
             _TablaDatos.Rows.Add(fila);
         }
 
+
+        /// <summary>
+        /// Idioma en que TraduceText devuelve los textos (el del programa anfitrión).
+        /// </summary>
+        public string Idioma { get; set; }
+
+        /// <summary>
+        /// El texto en el Idioma; el propio texto cuando no tiene traducción.
+        /// </summary>
+        public string TraduceText(string texto)
+        {
+            string traducido = _Languages != null && _Languages.Contains(Idioma) ? RecuperaTexto(texto, Idioma) : "";
+            return string.IsNullOrEmpty(traducido) ? texto : traducido;
+        }
 
         public string RecuperaTexto(string key, string keyLanguage)
         {

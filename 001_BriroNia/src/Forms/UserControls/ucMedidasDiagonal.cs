@@ -206,7 +206,7 @@ namespace BriroNia.Forms.UserControls
                     // Triangle check: the sides together must exceed the diagonal, and the left
                     // side must be shorter than it. 400, 500, 600 passes; 700, 500, 600 fails.
                     validos = (this.LI + this.LD > this.D && this.LI < this.D);
-                    if (this.LI > this.D)
+                    if (this.LI >= this.D)
                     {
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
                     }
@@ -222,7 +222,7 @@ namespace BriroNia.Forms.UserControls
                 {
                     // When LD is positive, this result replaces the one from the left-side check.
                     validos = (this.LI + this.LD > this.D && this.LD < this.D);
-                    if (this.LD > this.D)
+                    if (this.LD >= this.D)
                     {
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
                     }

@@ -88,7 +88,7 @@ namespace BriroNia.Forms.UserControls {
         }
 
         private void CargarImagenes() {
-            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreCentralNeutro.jpg")) {
+            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreDerechoLAbiertaNeutro.jpg")) {
                 pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + "plantaEncastreDerechoLAbiertaNeutro.jpg");
             }
         }

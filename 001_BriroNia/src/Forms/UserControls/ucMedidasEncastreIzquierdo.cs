@@ -79,7 +79,7 @@ namespace BriroNia.Forms.UserControls {
         }
 
         private void CargarImagenes() {
-            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreCentralNeutro.jpg")) {
+            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreIzquierdoNeutro.jpg")) {
                 pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + "plantaEncastreIzquierdoNeutro.jpg");
             }
         }

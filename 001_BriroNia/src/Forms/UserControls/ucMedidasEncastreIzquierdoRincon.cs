@@ -87,7 +87,7 @@ namespace BriroNia.Forms.UserControls {
         }
 
         private void CargarImagenes() {
-            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreCentralNeutro.jpg")) {
+            if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreIzquierdoLAbiertaNeutro.jpg")) {
                 pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + "plantaEncastreIzquierdoLAbiertaNeutro.jpg");
             }
         }

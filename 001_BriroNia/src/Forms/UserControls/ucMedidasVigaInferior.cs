@@ -12,8 +12,7 @@ namespace BriroNia.Forms.UserControls
     {
         public int DT
         {
-            // DT reads the same box as P, so in this panel DT always equals P.
-            get { int A; int.TryParse(tbVigaFondo.Text, out A); return A; }
+            get { return _DT; }
             set { _DT = value; }
         }
 
@@ -135,9 +134,6 @@ namespace BriroNia.Forms.UserControls
             return Resultado;
         }
 
-        /// <summary>
-        /// After this call DT returns rd, because DT reads the depth box.
-        /// </summary>
         public void EstablecerDimensiones(int ri, int rd, int l)
         {
             this.DT = ri;
