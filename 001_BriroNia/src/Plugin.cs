@@ -1,4 +1,6 @@
+using System.IO;
 using System.Windows.Forms;
+using System.Linq;
 using KD.SDK;
 using BriroNia.Classes;
 using BriroNia.Forms;
@@ -79,6 +81,53 @@ namespace BriroNia
                 CalculoEspecial.EstablecerDescripcionViga(_Appli, id, frm.L, frm.P, frm.DT, frm.CustInfoViga);
                 return true;
             }
+        }
+
+        /// <summary>
+        /// Coloca o quita los especiales por dimensiones del objeto activo, une sus combinaciones y
+        /// ejecuta las operaciones especiales de los bloques que se acaban de colocar.
+        /// </summary>
+        public bool ColocarEspeciales(int callParams)
+        {
+            int id = _Appli.Scene.GetActiveObject();
+            CalculoEspecial calculo = Calculo(id);
+            if (calculo == null)
+                return false;
+            string estadoAnterior = new SceneCustomInfoState(_Appli).GetCurrentObjectState(id);
+            calculo.ProcesaObjetoYColocaEspecial(id);
+            calculo.Combinaciones(id);
+            calculo.ProcesaObjetoEjecutaOperacionesEspeciales(id, estadoAnterior);
+            SpecialOperationInvoke.AppliKD = _Appli;
+            SpecialOperationInvoke.CheckAndRestoreInfoPrice(id);
+            return true;
+        }
+
+        /// <summary>
+        /// Coloca o quita los especiales de todos los objetos de la escena.
+        /// </summary>
+        public bool ColocarEspecialesEscena(int callParams)
+        {
+            CalculoEspecial calculo = Calculo(_Appli.Scene.GetActiveObject());
+            if (calculo == null)
+                return false;
+            calculo.ProcesarObjetosYColocarEspeciales();
+            return true;
+        }
+
+        /// <summary>
+        /// El cálculo sobre el catálogo del objeto (el fichero de ese nombre en la carpeta Catalogs),
+        /// abierto con la primera de las claves guardadas que lo abre.
+        /// </summary>
+        private CalculoEspecial Calculo(int id)
+        {
+            string fichero = QuaneRix.Application.Environment.Location + "Catalogs" + Path.DirectorySeparatorChar
+                + _Appli.Scene.ObjectGetInfo(id, SceneEnum.ObjectInfo.objectCatalogName);
+            foreach (string clave in new[] { "" }.Concat(Config.Claves))
+            {
+                if (_Appli.Catalog.FileLoad(fichero, clave))
+                    return new CalculoEspecial(_Appli, fichero, clave);
+            }
+            return null;
         }
 
         /// <summary>

@@ -6,6 +6,10 @@
 //                                          the host's Appli (the scene's unit: mm, or cm)
 //             encastre|diagonal|viga <id>  the plug-in's measuring dialog on that block
 //             claves | traducir            the plug-in's catalogue-keys and translation dialogs
+//             especiales <id> | especiales-escena
+//                                          special articles on that object (or on the whole scene),
+//                                          with the catalogue of the object's catalogue name in the
+//                                          Catalogs folder beside KdHost
 using System;
 using System.IO;
 using KD.SDK;
@@ -53,6 +57,15 @@ class Program
                 return Resultado(plugin.MedidasDiagonal(0), appli);
             case "viga":
                 return Resultado(plugin.MedidasViga(0), appli);
+            case "especiales":
+                plugin.ColocarEspeciales(0);
+                Console.WriteLine("Script del objeto {0}: {1}", appli.Scene.GetActiveObject(), appli.Scene.ObjectGetScript(appli.Scene.GetActiveObject()));
+                return 0;
+            case "especiales-escena":
+                plugin.ColocarEspecialesEscena(0);
+                appli.Scene.FileExportXML(Path.Combine(Path.GetTempPath(), "kdhost-especiales.xml"), true);
+                Console.WriteLine("Escena con especiales: " + Path.Combine(Path.GetTempPath(), "kdhost-especiales.xml"));
+                return 0;
             case "claves":
                 plugin.Claves(0);
                 return 0;

@@ -8,7 +8,7 @@
 //   titles<TAB>t0<TAB>t1...           column titles of the current table
 //   cluster                           starts a new cluster of the current table (the first row
 //                                     of a table without one opens cluster 0)
-//   row<TAB>c0<TAB>c1...              a line of the current cluster
+//   row<TAB>c0<TAB>c1...              a line of the current cluster ("\n" in a cell: a line break)
 //   resource<TAB>name                 a row of the Resources table; the text follows up to a
 //                                     line holding only "end"
 //   dico<TAB>key<TAB>LANG=text...     a dictionary entry and its texts by language
@@ -103,7 +103,7 @@ namespace KD.SDK
                     case "row":
                         if (tabla.Clusters.Count == 0)
                             tabla.Clusters.Add(new List<List<string>>());
-                        tabla.Clusters.Last().Add(campos.Skip(1).ToList());
+                        tabla.Clusters.Last().Add(campos.Skip(1).Select(c => c.Replace("\\n", "\n")).ToList());
                         break;
                     case "resource":
                         var texto = new StringBuilder();
@@ -144,7 +144,7 @@ namespace KD.SDK
                     {
                         sb.Append("cluster\n");
                         foreach (var linea in cluster)
-                            sb.Append("row\t").Append(string.Join("\t", linea)).Append('\n');
+                            sb.Append("row\t").Append(string.Join("\t", linea.Select(c => c.Replace("\n", "\\n")))).Append('\n');
                     }
                 }
                 foreach (var recurso in _Recursos)

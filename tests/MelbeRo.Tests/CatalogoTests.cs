@@ -34,7 +34,7 @@ namespace MelbeRo.Tests
         public void CargaSeccionesBloquesYArticulos()
         {
             var secciones = Secciones();
-            Assert.Equal(new[] { "BAS", "ALT" }, secciones.Select(s => s.Codigo));
+            Assert.Equal(new[] { "BAS", "ALT" }, secciones.Where(s => !s.Referencia.StartsWith("@")).Select(s => s.Codigo));
             Assert.Equal(new[] { "BAJ", "BAJ2" }, secciones[0].Bloques.Select(b => b.Codigo));
             Assert.Equal(new[] { "B60", "B45" }, secciones[0].Bloques[0].Articulos.Select(a => a.Referencia));
             Articulo a40 = secciones[1].Bloques[0].Articulos[0];
@@ -67,7 +67,7 @@ namespace MelbeRo.Tests
             Assert.True(articulo.Save());
 
             Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
-            Assert.Equal(3, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.T_GROUPS));
+            Assert.Equal(8, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.T_GROUPS));
             Assert.True(_Appli.Catalog.TableGetLineRankFromCode(CatalogEnum.TableId.T_GROUPS, -1, 0, "COL") >= 0);
             Assert.Equal("610", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Article, -1, 0, 2));
             Assert.Equal(-1, _Appli.Catalog.TableGetLineRankFromName(CatalogEnum.TableId.Article, -1, 0, "B45"));

@@ -287,8 +287,8 @@ namespace BriroNia.Classes
                 
                 if (!String.IsNullOrEmpty(especialdiferido))
                 {
-                    // Runs against _IdObject, which may now be a child block if an operation was
-                    // launched above; the deferred marker is then cleared on that same id.
+                    // Runs against the object itself, whose deferred marker is then cleared.
+                    _IdObject = idObject;
                     LaunchSpecialOperationInvoke(especialdiferido);                    
                     _Appli.Scene.ObjectSetCustomInfo(_IdObject, "", "SOR_");  
                 }

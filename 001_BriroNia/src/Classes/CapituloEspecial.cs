@@ -194,7 +194,7 @@ namespace BriroNia.Classes
                     _OperacionesEspeciales = new Dictionary<string, List<object>>();
                     if (BloqueOperacionesEspeciales != null)
                     {
-                        string[] bloques = BloqueOperacionesEspeciales.Script.Split(new string[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+                        string[] bloques = BloqueOperacionesEspeciales.Script.Split(new string[] { "\r\n", "\n" }, StringSplitOptions.RemoveEmptyEntries);
                         if (bloques.Count() > 0)
                         {
 
@@ -946,7 +946,7 @@ namespace BriroNia.Classes
                         {
                             articulosEspeciales[posicionEspecial] = CombinacionEspecial(item, articulosEspeciales[posicionEspecial]);
                         }
-                        if (articulosEspeciales == null)
+                        if (articulosEspeciales[posicionEspecial] == null)
                         {
                             articulosEspeciales[posicionEspecial] = ObtenerEspecialEnSobreDimensionado(item);
                         }
@@ -1570,7 +1570,7 @@ namespace BriroNia.Classes
         public static string DetectaTipoDeCajeo(string descripcion)
         {
             string tipo = "";
-            string[] lineasDescripcion = descripcion.Split(new string[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            string[] lineasDescripcion = descripcion.Split(new string[] { "\r\n", "\n" }, StringSplitOptions.RemoveEmptyEntries);
             if (lineasDescripcion.Count() > 1)
             {
                 string[] opcionesCajeo = lineasDescripcion[0].Split(new string[] { " " }, StringSplitOptions.RemoveEmptyEntries);
@@ -1592,7 +1592,7 @@ namespace BriroNia.Classes
         public static string DetectaTipoDeChaflan(string descripcion)
         {
             string tipo = "";
-            string[] lineasDescripcion = descripcion.Split(new string[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            string[] lineasDescripcion = descripcion.Split(new string[] { "\r\n", "\n" }, StringSplitOptions.RemoveEmptyEntries);
             if (lineasDescripcion.Count() > 1)
             {
                 string[] opcionesCajeo = lineasDescripcion[0].Split(new string[] { " " }, StringSplitOptions.RemoveEmptyEntries);

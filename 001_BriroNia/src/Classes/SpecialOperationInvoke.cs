@@ -115,7 +115,7 @@ namespace BriroNia.Classes
 
         public bool ObjectStateSaved(int idObject)
         {
-            return string.IsNullOrEmpty(GetObjectStateInCustomInfo(idObject));
+            return !string.IsNullOrEmpty(GetObjectStateInCustomInfo(idObject));
         }
 
         public string GetObjectStateInCustomInfo(int idObject)
@@ -145,7 +145,7 @@ namespace BriroNia.Classes
             if (infoCajeo.Contains(Environment.NewLine))
             {
                 int nlIndx = infoCajeo.IndexOf(Environment.NewLine);
-                infoCajeo = infoCajeo.Substring(nlIndx + 2);
+                infoCajeo = infoCajeo.Substring(nlIndx + Environment.NewLine.Length);
             }
 
             return infoCajeo;
