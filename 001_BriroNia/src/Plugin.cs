@@ -93,8 +93,9 @@ namespace BriroNia
             CalculoEspecial calculo = Calculo(id);
             if (calculo == null)
                 return false;
-            string estadoAnterior = new SceneCustomInfoState(_Appli).GetCurrentObjectState(id);
             calculo.ProcesaObjetoYColocaEspecial(id);
+            // Los bloques que ya ejecutaron su operación al colocar el especial cuentan como colocados.
+            string estadoAnterior = new SceneCustomInfoState(_Appli).GetCurrentObjectState(id);
             calculo.Combinaciones(id);
             calculo.ProcesaObjetoEjecutaOperacionesEspeciales(id, estadoAnterior);
             SpecialOperationInvoke.AppliKD = _Appli;

@@ -10,6 +10,8 @@
 //                                          special articles on that object (or on the whole scene),
 //                                          with the catalogue of the object's catalogue name in the
 //                                          Catalogs folder beside KdHost
+// A command that changes the scene saves it back to the scene file (the host's save). The host's
+// language: the optional setting KDHOST_IDIOMA (ESP, ENG, FRA...; ESP when not set).
 using System;
 using System.IO;
 using KD.SDK;
@@ -24,6 +26,7 @@ class Program
             return 1;
         }
         var appli = new Appli();
+        appli.SetLanguage(Environment.GetEnvironmentVariable("KDHOST_IDIOMA") ?? "ESP");
         appli.Scene.FileImportXML(args[0]);
         if (args[1] != "-" && !appli.Catalog.FileLoad(args[1], args[2] == "-" ? "" : args[2]))
         {
@@ -52,19 +55,20 @@ class Program
         switch (args[3])
         {
             case "encastre":
-                return Resultado(plugin.MedidasEncastre(0), appli);
+                return Resultado(plugin.MedidasEncastre(0), appli, args[0]);
             case "diagonal":
-                return Resultado(plugin.MedidasDiagonal(0), appli);
+                return Resultado(plugin.MedidasDiagonal(0), appli, args[0]);
             case "viga":
-                return Resultado(plugin.MedidasViga(0), appli);
+                return Resultado(plugin.MedidasViga(0), appli, args[0]);
             case "especiales":
                 plugin.ColocarEspeciales(0);
+                appli.Scene.FileExportXML(args[0], true);
                 Console.WriteLine("Script del objeto {0}: {1}", appli.Scene.GetActiveObject(), appli.Scene.ObjectGetScript(appli.Scene.GetActiveObject()));
                 return 0;
             case "especiales-escena":
                 plugin.ColocarEspecialesEscena(0);
-                appli.Scene.FileExportXML(Path.Combine(Path.GetTempPath(), "kdhost-especiales.xml"), true);
-                Console.WriteLine("Escena con especiales: " + Path.Combine(Path.GetTempPath(), "kdhost-especiales.xml"));
+                appli.Scene.FileExportXML(args[0], true);
+                Console.WriteLine("Escena con especiales: " + args[0]);
                 return 0;
             case "claves":
                 plugin.Claves(0);
@@ -77,9 +81,11 @@ class Program
         return 1;
     }
 
-    static int Resultado(bool guardado, Appli appli)
+    static int Resultado(bool guardado, Appli appli, string escena)
     {
         int id = appli.Scene.GetActiveObject();
+        if (guardado)
+            appli.Scene.FileExportXML(escena, true);
         Console.WriteLine(guardado ? "Descripción del bloque {0}:\n{1}" : "Sin cambios en el bloque {0}", id,
             appli.Scene.ObjectGetInfo(id, SceneEnum.ObjectInfo.OI_CUSTOM_STRING10));
         return 0;

@@ -1,6 +1,18 @@
 // Stand-in for the CAD host's SDK: the scene, a tree of objects with integer ids, their info
 // fields, scripts and custom info. The host's part loads it from the scene XML (FileImportXML)
-// and FileExportXML writes it back in the same form, with the objects' current values.
+// and FileExportXML writes it back in the same form, with the objects' current values; an item's
+// elements keep the scene export's order (CamposOrden). What the export has no element for is
+// kept in the stand-in's own elements, read back on import:
+//   <Info Id="n">value</Info>              an info field outside CamposXml (n: its number)
+//   <CustomInfo Key="k">value</CustomInfo> custom info of the item, or of the scene under <Scene>
+//   <PlacedDescription>                    the description the object was placed with, when the
+//                                          current one differs (ObjectRestoreDescription)
+// Script blocks: ObjectSetScript places, as children of the object, the block of each "&<code>"
+// token that the new script adds (unless a child already has that block code) and removes a
+// child of each token it drops. A placed block takes from the catalogue loaded in the session
+// its block code, its first article's reference (Reference and KeyRef), that article's price
+// (column 2 of the price table, PurchasePrice) and the block's description, and is marked as the plug-in reads a block placed by a script: OI_CUSTOM_INFO4
+// "1" (placed by the program) and OI_CUSTOM_INTEGER15 "1" (active).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -51,6 +63,14 @@ namespace KD.SDK
             Campo(SceneEnum.ObjectInfo.Width, "Dx"),
             Campo(SceneEnum.ObjectInfo.Depth, "Dy"),
             Campo(SceneEnum.ObjectInfo.Height, "Dz"),
+        };
+
+        // An item's elements in the order of the scene export; others go before them.
+        private static readonly string[] CamposOrden =
+        {
+            "ItemId", "XmlParentItemId", "Script", "Info", "CustomInfo", "PlacedDescription", "BlockCode", "CatalogName",
+            "Description", "SupplierId", "SupplierCode", "SupplierName", "Quantity", "Dx", "Dy", "Dz", "DxOrder", "DyOrder",
+            "DzOrder", "PurchasePrice", "SellPrice", "Topic", "Layer", "Model", "Detail", "SubItems"
         };
 
         private static KeyValuePair<SceneEnum.ObjectInfo, string> Campo(SceneEnum.ObjectInfo info, string nombre)
@@ -138,8 +158,59 @@ namespace KD.SDK
             Objeto obj = Obj(id);
             if (obj == null)
                 return false;
+            var anteriores = Bloques(obj.Script);
             obj.Script = script ?? "";
+            var nuevos = Bloques(obj.Script);
+            foreach (string codigo in anteriores.Except(nuevos))
+            {
+                int hijo = obj.Hijos.FirstOrDefault(h => ObjectGetInfo(h, SceneEnum.ObjectInfo.OI_BLOCKCODE) == codigo);
+                if (hijo > 0)
+                    Quita(hijo);
+            }
+            foreach (string codigo in nuevos.Except(anteriores))
+            {
+                if (!obj.Hijos.Any(h => ObjectGetInfo(h, SceneEnum.ObjectInfo.OI_BLOCKCODE) == codigo))
+                    ColocaBloque(obj, codigo);
+            }
             return true;
+        }
+
+        private static List<string> Bloques(string script)
+        {
+            return System.Text.RegularExpressions.Regex.Matches(script, "&([^\\s&]+)").Cast<System.Text.RegularExpressions.Match>()
+                .Select(m => m.Groups[1].Value).Distinct().ToList();
+        }
+
+        /// <summary>
+        /// Places the block of that code, from the catalogue loaded in the session, as a child of
+        /// the object; nothing when the catalogue has no such block.
+        /// </summary>
+        private void ColocaBloque(Objeto padre, string codigo)
+        {
+            Catalog catalogo = Appli.Sesion.Catalog;
+            int linea = catalogo.TableGetLineRankFromCode(CatalogEnum.TableId.Block, -1, 0, codigo);
+            if (linea < 0)
+                return;
+            string referencia = catalogo.TableGetLineInfo(CatalogEnum.TableId.Article, linea, 0, 0);
+            var obj = new Objeto { Id = _Objetos.Keys.Max() + 1, Padre = padre.Id, Heading = padre.Heading, Elemento = new XElement("SubItem") };
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_BLOCKCODE] = codigo;
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_REF] = referencia;
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_REFCODE] = referencia;
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_CST_STR_7] = catalogo.TableGetLineInfo(CatalogEnum.TableId.TUNOPRECIO, -1,
+                catalogo.TableGetLineRankFromName(CatalogEnum.TableId.TUNOPRECIO, -1, 0, referencia), 2);
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_CUSTOM_STRING10] = obj.DescripcionOriginal = catalogo.TableGetLineInfo(CatalogEnum.TableId.Block, -1, linea, 8);
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_CUSTOM_INFO4] = "1";
+            obj.Info[(int)SceneEnum.ObjectInfo.OI_CUSTOM_INTEGER15] = "1";
+            _Objetos[obj.Id] = obj;
+            padre.Hijos.Add(obj.Id);
+        }
+
+        private void Quita(int id)
+        {
+            foreach (int hijo in Hijos(id, true))
+                _Objetos.Remove(hijo);
+            _Objetos[_Objetos[id].Padre].Hijos.Remove(id);
+            _Objetos.Remove(id);
         }
 
         public string ObjectGetCustomInfo(int id, string key)
@@ -206,6 +277,7 @@ namespace KD.SDK
             _Headings = raiz.Element("Headings") == null ? new List<XElement>() : raiz.Element("Headings").Elements("Heading").Select(h => new XElement(h)).ToList();
             _Cabecera = new XElement(raiz);
             _Cabecera.Elements("Headings").Remove();
+            LeeCustomInfo(_Cabecera, _CustomInfo);
             for (int h = 0; h < _Headings.Count; h++)
             {
                 XElement items = _Headings[h].Element("Items");
@@ -228,10 +300,14 @@ namespace KD.SDK
             obj.Elemento.Elements("SubItems").Remove();
             foreach (var campo in CamposXml)
                 obj.Info[(int)campo.Key] = Lee(item, campo.Value);
+            foreach (XElement info in item.Elements("Info"))
+                obj.Info[(int)info.Attribute("Id")] = info.Value;
+            LeeCustomInfo(obj.Elemento, obj.CustomInfo);
             obj.Info[(int)SceneEnum.ObjectInfo.OI_LAYER] = (string)item.Element("Layer")?.Attribute("Code") ?? "";
             obj.Topic = (string)item.Element("Topic")?.Attribute("Code") ?? "";
             obj.Script = (string)item.Element("Script") ?? "";
-            obj.DescripcionOriginal = obj.Info[(int)SceneEnum.ObjectInfo.OI_CUSTOM_STRING10];
+            obj.DescripcionOriginal = (string)item.Element("PlacedDescription") ?? obj.Info[(int)SceneEnum.ObjectInfo.OI_CUSTOM_STRING10];
+            obj.Elemento.Elements().Where(e => e.Name == "Info" || e.Name == "PlacedDescription").Remove();
             _Objetos[id] = obj;
             if (padre >= 0)
                 _Objetos[padre].Hijos.Add(id);
@@ -241,6 +317,21 @@ namespace KD.SDK
                 foreach (XElement subItem in subItems.Elements("SubItem"))
                     Importa(subItem, id, heading);
             }
+        }
+
+        /// <summary>
+        /// Reads the element's CustomInfo children into the dictionary and takes them out.
+        /// </summary>
+        private static void LeeCustomInfo(XElement elemento, Dictionary<string, string> customInfo)
+        {
+            foreach (XElement info in elemento.Elements("CustomInfo"))
+                customInfo[(string)info.Attribute("Key")] = info.Value;
+            elemento.Elements("CustomInfo").Remove();
+        }
+
+        private static IEnumerable<XElement> CustomInfo(Dictionary<string, string> customInfo)
+        {
+            return customInfo.Select(c => new XElement("CustomInfo", new XAttribute("Key", c.Key), c.Value));
         }
 
         private static string Lee(XElement item, string nombre)
@@ -258,6 +349,7 @@ namespace KD.SDK
                 heading.Add(new XElement("Items", _Objetos.Values.Where(o => o.Padre < 0 && o.Heading == h).Select(o => Exporta(o, "Item"))));
                 headings.Add(heading);
             }
+            raiz.Add(CustomInfo(_CustomInfo));
             raiz.Add(headings);
             new XDocument(new XDeclaration("1.0", "utf-8", null), raiz).Save(path);
             return true;
@@ -280,7 +372,14 @@ namespace KD.SDK
             item.SetElementValue("Script", obj.Script);
             if (obj.Padre >= 0)
                 item.SetElementValue("XmlParentItemId", obj.Padre);
-            item.Add(new XElement("SubItems", obj.Hijos.Select(h => Exporta(_Objetos[h], "SubItem"))));
+            int[] enXml = CamposXml.Select(c => (int)c.Key).Concat(new[] { (int)SceneEnum.ObjectInfo.OI_LAYER }).ToArray();
+            item.Add(obj.Info.Where(i => !enXml.Contains(i.Key)).Select(i => new XElement("Info", new XAttribute("Id", i.Key), i.Value)));
+            item.Add(CustomInfo(obj.CustomInfo));
+            if (obj.DescripcionOriginal != ObjectGetInfo(obj.Id, SceneEnum.ObjectInfo.OI_CUSTOM_STRING10))
+                item.Add(new XElement("PlacedDescription", obj.DescripcionOriginal));
+            if (obj.Hijos.Count > 0)
+                item.Add(new XElement("SubItems", obj.Hijos.Select(h => Exporta(_Objetos[h], "SubItem"))));
+            item.ReplaceNodes(item.Elements().OrderBy(e => Array.IndexOf(CamposOrden, e.Name.LocalName)).ToList());
             return item;
         }
 

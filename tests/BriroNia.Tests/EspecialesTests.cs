@@ -1,4 +1,5 @@
 using System.IO;
+using System.Linq;
 using BriroNia.Classes;
 using KD.SDK;
 using Xunit;
@@ -39,45 +40,50 @@ namespace BriroNia.Tests
             Assert.DoesNotContain("&N__B", _Appli.Scene.ObjectGetScript(1));
         }
     
-        // A second child block (id 6) of the cabinet: the special block the host placed for "&N__B",
-        // with the article whose reference names operation 1, and a price of its own.
-        private const string BloqueEspecial = "<SubItem Reference=\"ESPN30\" KeyRef=\"ESPN30#1\"><ItemId>6</ItemId><BlockCode>N__B</BlockCode>" +
-            "<PurchasePrice>200</PurchasePrice><Quantity>1</Quantity></SubItem></SubItems>";
-
-        private static EspecialesTests ConBloqueEspecial()
-        {
-            int n = 0;
-            return new EspecialesTests(s => System.Text.RegularExpressions.Regex.Replace(s, "</SubItems>", m => n++ == 0 ? BloqueEspecial : m.Value));
-        }
-
         [Fact]
-        public void EjecutaLaOperacionEspecialDelBloqueColocadoYGuardaSuPrecio()
+        public void EjecutaUnaVezLaOperacionDelBloqueColocadoYGuardaSuPrecio()
         {
-            var t = ConBloqueEspecial();
-            t._Appli.Scene.ObjectSetInfo(6, "1", SceneEnum.ObjectInfo.OI_CUSTOM_INFO4);
-            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
-            // 30 % of 200 plus the catalogue price of ESPN30#1 (40).
-            Assert.Equal("100", t._Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
+            Assert.True(new Plugin(_Appli).ColocarEspeciales(0));
+            // The host placed the block of "&N__B" (id 6, article ESPN30#1 at 40): operation 1 gives
+            // 30 % of 40 plus 40; a second run would give 55.6.
+            Assert.Equal("N__B", _Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_BLOCKCODE));
+            Assert.Equal("52", _Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
 
-            t._Appli.Scene.ObjectSetInfo(6, "0", SceneEnum.ObjectInfo.OI_CST_STR_7);
-            SpecialOperationInvoke.AppliKD = t._Appli;
+            _Appli.Scene.ObjectSetInfo(6, "0", SceneEnum.ObjectInfo.OI_CST_STR_7);
+            SpecialOperationInvoke.AppliKD = _Appli;
             Assert.True(SpecialOperationInvoke.CheckAndRestoreInfoPrice(6));
-            Assert.Equal("100", t._Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
+            Assert.Equal("52", _Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
         }
 
         [Fact]
-        public void UneLaCombinacionDeDosBloquesActivos()
+        public void UneEnSuCombinacionLosEspecialesDeAnchoYFondo()
         {
-            var t = ConBloqueEspecial();
-            t._Appli.Scene.ObjectSetInfo(1, "600", SceneEnum.ObjectInfo.Width);
-            t._Appli.Scene.ObjectSetScript(1, "BAJ(W=600) &N__B &CAJ");
-            t._Appli.Scene.ObjectSetInfo(6, "BAJ", SceneEnum.ObjectInfo.OI_BLOCKCODE);
-            t._Appli.Scene.ObjectSetInfo(2, "1", SceneEnum.ObjectInfo.OI_CUSTOM_INTEGER15);
-            t._Appli.Scene.ObjectSetInfo(6, "1", SceneEnum.ObjectInfo.OI_CUSTOM_INTEGER15);
+            var t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>650</Dx><Dy>600</Dy>"));
             Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
             string script = t._Appli.Scene.ObjectGetScript(1);
-            Assert.Contains("&CMB1", script);
-            Assert.DoesNotContain("&CAJ", script);
+            Assert.EndsWith("&CMB2", script);
+            Assert.DoesNotContain("&N__B", script);
+            Assert.Equal(new[] { "CAJ", "CMB2" }, Enumerable.Range(0, t._Appli.Scene.ObjectGetChildrenNb(1, false))
+                .Select(i => t._Appli.Scene.ObjectGetInfo(t._Appli.Scene.ObjectGetChildId(1, i, false), SceneEnum.ObjectInfo.OI_BLOCKCODE)));
+        }
+
+        [Fact]
+        public void LaOperacionDiferidaSeEjecutaEnLaSiguientePasadaDeLaEscenaGuardada()
+        {
+            // A deeper cabinet with a door front: the depth special's operation 2 adds the door-cut
+            // surcharge and leaves itself deferred on the cabinet.
+            var t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>600</Dx><Dy>600</Dy>")
+                .Replace("<ItemId>1</ItemId>", "<ItemId>1</ItemId><Script>_1PH </Script>"));
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.Contains("&_STOSAREC", t._Appli.Scene.ObjectGetScript(1));
+            Assert.Equal("ESPR56#2", t._Appli.Scene.RecuperarVariable(1, SpecialOperationInvoke.SOR));
+
+            string fichero = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+            t._Appli.Scene.FileExportXML(fichero, true);
+            t._Appli.Scene.FileImportXML(fichero);
+            t._Appli.Scene.SetActiveObject(1);
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.Equal("", t._Appli.Scene.RecuperarVariable(1, SpecialOperationInvoke.SOR));
         }
 
         [Fact]

@@ -134,6 +134,50 @@ namespace BriroNia.Tests
             Assert.Equal(new[] { 120, 80, 0 }, new[] { l, p2, dt });
         }
 
+        /// <summary>
+        /// Opens the dialog, lets the action read or write it, and saves.
+        /// </summary>
+        private void Acepta(Func<Plugin, bool> orden, Action<Form> accion)
+        {
+            using (var dialogos = new Dialogos())
+            {
+                dialogos.Responde = f =>
+                {
+                    accion(f);
+                    Dialogos.Control<Button>(f, "bGuardarCambios").PerformClick();
+                };
+                Assert.True(orden(new Plugin(_Appli)));
+                Assert.Empty(dialogos.Mensajes);
+            }
+        }
+
+        [Fact]
+        public void LaVigaCentralSeReabreEnLaEscenaGuardadaYAceptarNoRepiteLasMedidas()
+        {
+            var valores = new Dictionary<string, string> { { "tbVigaAncho", "120" }, { "tbVigaFondo", "80" }, { "tbVigaDistanciaSuperior", "300" } };
+            Acepta(p => p.MedidasViga(0), f =>
+            {
+                Dialogos.Control<ComboBox>(f, "cbPosicionViga").SelectedIndex = 1;
+                Escribe(f, valores);
+            });
+            string guardada = Descripcion;
+            // The host saves the scene and opens it again.
+            string fichero = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+            _Appli.Scene.FileExportXML(fichero, true);
+            _Appli.Scene.FileImportXML(fichero);
+            _Appli.Scene.SetActiveObject(2);
+            int posicion = -1;
+            Dictionary<string, string> leidos = null;
+            Acepta(p => p.MedidasViga(0), f =>
+            {
+                posicion = Dialogos.Control<ComboBox>(f, "cbPosicionViga").SelectedIndex;
+                leidos = Lee(f, valores.Keys);
+            });
+            Assert.Equal(1, posicion);
+            Assert.Equal(valores, leidos);
+            Assert.Equal(guardada, Descripcion);
+        }
+
         [Fact]
         public void AnadeUnaClaveDeCatalogo()
         {

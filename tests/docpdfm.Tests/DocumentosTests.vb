@@ -56,6 +56,7 @@ Public Class DocumentosTests
             Assert.Equal({"B60", "301", "0"}, {items(0)(2), items(0)(7), items(0)(8)})
             Assert.Equal({"CAJ1", "12"}, {items(1)(2), items(1)(7)})
             Assert.Equal({"CUB2", "35"}, {items(3)(2), items(3)(8)})
+            Assert.EndsWith("Color: G1 Gris", items(3)(6))
             Assert.Equal({"HORNO1", "400"}, {items(4)(2), items(4)(8)})
             Assert.Equal("PEDIDO", Parametro(lineas, "Titulo"))
             ' (600·560·720·2 + 400·330·700 + 595·550·595) mm³ in m³, plus the 10 % increment.

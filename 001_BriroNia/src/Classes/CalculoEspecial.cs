@@ -342,7 +342,10 @@ namespace BriroNia.Classes
                     string refText = _Appli.Scene.ObjectGetInfo(bloqueId, SceneEnum.ObjectInfo.OI_REFCODE);
                     if (!string.IsNullOrEmpty(CapituloEspecial.RecuperaOperacionDeReferencia(refText)))
                     {
+                        // La operación se ejecuta sobre su bloque, como al colocar el especial.
+                        _IdObject = bloqueId;
                         this.LaunchSpecialOperationInvoke(refText);
+                        _IdObject = idObject;
                     }
                 }
             }
