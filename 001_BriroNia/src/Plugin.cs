@@ -31,6 +31,7 @@ namespace BriroNia
             _Appli = appli;
             Version = Config.Version;
             Traduce = new Translations("ESP", null, Config.PathTranslation) { Idioma = appli.GetLanguage() };
+            CalculoEspecial.TraduceLados(appli, Traducciones);
         }
 
         private Translations Traducciones

@@ -97,6 +97,27 @@ namespace BriroNia.Tests
         }
 
         [Fact]
+        public void LaEscenaDejaLosArticulosDeOtroCatalogoYUnMuebleMasAltoSinEspecialDeAlto()
+        {
+            // The cabinet is taller than its article and the catalogue has no height special; the
+            // oven belongs to another catalogue.
+            var t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy><Dz>720</Dz>", "<Dx>600</Dx><Dy>580</Dy><Dz>800</Dz>"));
+            Assert.True(new Plugin(t._Appli).ColocarEspecialesEscena(0));
+            Assert.Equal("", t._Appli.Scene.ObjectGetScript(1));
+            Assert.Equal("", t._Appli.Scene.ObjectGetScript(4));
+        }
+
+        [Fact]
+        public void DosBloquesColocadosCuentanComoColocados()
+        {
+            var estado = new SceneCustomInfoState(_Appli);
+            string anterior = "1@ESPN30#1--N__B--6-#-ESPR56#2--R__B--7";
+            Assert.True(estado.ComponenteColocado(1, 6, anterior));
+            Assert.True(estado.ComponenteColocado(1, 7, anterior));
+            Assert.False(estado.ComponenteColocado(1, 8, anterior));
+        }
+
+        [Fact]
         public void ElEstadoVacioNoCuentaComoGuardado()
         {
             var estado = new SceneCustomInfoState(_Appli);

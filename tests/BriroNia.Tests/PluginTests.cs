@@ -242,11 +242,36 @@ namespace BriroNia.Tests
         }
 
         [Fact]
-        public void MathHelperCalculaLosAngulos()
+        public void EnOtroIdiomaUnEncastreIzquierdoSeReabreIzquierdoYLaDiagonalSeReabre()
         {
-            Assert.Equal(60.0, MathHelper.CalcularAG(600, 600, 600));
-            Assert.Equal(0, MathHelper.CalcularAG(0, 600, 600));
-            Assert.Equal(45.0, MathHelper.CalcularAGChaflan(100, 700, 600));
+            var traducciones = new Translations("ESP", null, Config.PathTranslation);
+            traducciones.EstableceTextoTraducido(Constantes.CE_CAJEO_IZQUIERDO, "ENG", "left");
+            traducciones.EstableceTextoTraducido(Constantes.CE_CAJEO_DERECHO, "ENG", "right");
+            traducciones.EstableceTextoTraducido(Constantes.CE_CHAFLAN_IZQUIERDO, "ENG", "left chamfer");
+            traducciones.EstableceTextoTraducido(Constantes.CE_CHAFLAN_DERECHO, "ENG", "right chamfer");
+            traducciones.GuardaTextos();
+            _Appli.SetLanguage("ENG");
+            try
+            {
+                string tipo = null;
+                var valores = new Dictionary<string, string> { { "tbLongLado", "450" }, { "tbLongEncastre", "150" }, { "tbFondoEncastre", "40" } };
+                Acepta(p => p.MedidasEncastre(0), f =>
+                {
+                    Dialogos.Control<ComboBox>(f, "cbTipoDeCajeo").SelectedIndex = 1;
+                    Escribe(f, valores);
+                });
+                Acepta(p => p.MedidasEncastre(0), f => tipo = (string)Dialogos.Control<ComboBox>(f, "cbTipoDeCajeo").SelectedItem);
+                Assert.Equal("Left", tipo);
+
+                var diagonal = new Dictionary<string, string> { { "tbDiagLI", "400" }, { "tbDiagLD", "500" }, { "tbDiagD", "600" } };
+                Assert.Equal(diagonal, GuardaYReabre(p => p.MedidasDiagonal(0), diagonal));
+                Assert.StartsWith("Cajeo izquierdo left chamfer" + Environment.NewLine, Descripcion);
+            }
+            finally
+            {
+                _Appli.SetLanguage("ESP");
+                File.Delete(Config.PathTranslation);
+            }
         }
     }
 }

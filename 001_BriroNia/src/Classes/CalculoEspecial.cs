@@ -58,6 +58,15 @@ namespace BriroNia.Classes
             _PathXml = Config.PathSceneXml;
             _CapituloEspecial = new CapituloEspecial(_Appli, catalogo, clave);
             _Translations = new Translations("ESP", null, Config.PathTranslation);
+            TraduceLados(_Appli, _Translations);
+        }
+
+        /// <summary>
+        /// Las palabras de los lados de cajeo y chaflán en el idioma del anfitrión; las usan el
+        /// cálculo y los diálogos de medidas.
+        /// </summary>
+        public static void TraduceLados(Appli _Appli, Translations _Translations)
+        {
             ADD_CAJEO_DERECHO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_DERECHO_INT], _Appli.GetLanguage());
             ADD_CAJEO_IZQUIERDO = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_IZQUIERDO_INT], _Appli.GetLanguage());
             ADD_CAJEO_CENTRAL = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_CENTRAL_INT], _Appli.GetLanguage());
@@ -88,7 +97,9 @@ namespace BriroNia.Classes
                 // _IdObject is the shared current object for every helper below, so it has to be
                 // set before each item is processed.
                 int.TryParse(art.ItemId, out _IdObject);
-                ProcesaObjetoYColocaEspecial(art);
+                // Items of another catalogue (their heading's) are left alone.
+                if (string.Equals(art.CatalogFileName, System.IO.Path.GetFileName(_FicheroCatalogo), StringComparison.OrdinalIgnoreCase))
+                    ProcesaObjetoYColocaEspecial(art);
             }
         }
 

@@ -901,8 +901,6 @@ namespace BriroNia.Classes
                     }
                 }
             }
-            // The single-dimension lookups are added even when they return an empty list.
-            // RecuperarArticuloEspecial is then called with that empty group.
             if (item.DiferenciaAnchura)
             {
                 if (!encontradoEspecialGeneral[0] && !encontradoEspecialGeneral[2] && !encontradoEspecialGeneral[1])
@@ -925,9 +923,10 @@ namespace BriroNia.Classes
                 }
             }
 
-            // Each group gives at most one article. After that, a recess combination takes
+            // An empty group gives no special. Each group gives at most one article. After that, a recess combination takes
             // priority over a plain combination, and the plain combination is applied only when
             // the item has no recess.
+            bloquesEspeciales.RemoveAll(b => b.Count == 0);
             if (bloquesEspeciales.Count > 0)
             {
                 foreach (List<Bloque> bloques in bloquesEspeciales)

@@ -326,14 +326,14 @@ namespace BriroNia.Classes
             bool colocado = false;
             if (objState != null)
             {
-                var listComps = objState.Split(new string[] { "@" }, StringSplitOptions.RemoveEmptyEntries);
+                var listComps = objState.Split(new string[] { "@", STRING_STATE_SEP }, StringSplitOptions.RemoveEmptyEntries);
                 foreach (string s in listComps)
                 {
                     var idStr = s.Split(new string[] { STRING_COMPINFO_SEP }, StringSplitOptions.RemoveEmptyEntries);
                     int idStrParsed;
                     if (idStr.Count() > 2 && int.TryParse(idStr[2], out idStrParsed))
                     {
-                        colocado = idComp == idStrParsed;
+                        colocado |= idComp == idStrParsed;
                     }
                 }
             }

@@ -248,10 +248,17 @@ namespace BriroNia.Utils
         public string Idioma { get; set; }
 
         /// <summary>
-        /// El texto en el Idioma; el propio texto cuando no tiene traducción.
+        /// El texto en el Idioma; el propio texto cuando no tiene traducción. Un texto que el
+        /// fichero aún no tiene se añade a él, para que el traductor lo ofrezca.
         /// </summary>
         public string TraduceText(string texto)
         {
+            if (!_ValoresBase.Contains(texto))
+            {
+                AltaDeTexto(texto);
+                _ValoresBase.Add(texto);
+                GuardaTextos();
+            }
             string traducido = _Languages != null && _Languages.Contains(Idioma) ? RecuperaTexto(texto, Idioma) : "";
             return string.IsNullOrEmpty(traducido) ? texto : traducido;
         }

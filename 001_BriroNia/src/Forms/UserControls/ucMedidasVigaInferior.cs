@@ -111,9 +111,9 @@ namespace BriroNia.Forms.UserControls
         }
 
         /// <summary>
-        /// With DT equal to P, the height check becomes P + L &lt;= height. For height 720 and P
-        /// 100, L 620 passes and 621 fails. P must also stay below the depth, and P and L must be
-        /// at least 1.
+        /// The dialog gives the lower beam a DT of 0, so the height check becomes L &lt;= height.
+        /// For height 720, L 720 passes and 721 fails. P must also stay below the depth, and P
+        /// and L must be at least 1.
         /// </summary>
         public bool DatosValidos(out string msjError)
         {
