@@ -36,7 +36,7 @@ class Program
             string.Join(", ", b60.ArticuloPrecio.ListaArticuloPrecioGrupo.Select(g => g.ColumnTitle + "=" + g.Price)));
 
         // Escribir filas, borrar y guardar
-        secciones.AddWrite("COL", "Columnas", 0);
+        secciones.AddWrite("COL", "Columnas", 0, 0, -1);
         secciones[0].Bloques[0].Articulos[0].WriteAncho(610, -1, 0);
         new Articulo(new TablaArticulos(appli, fichero, "")).DeleteLineByReference("B45");
         Console.WriteLine("Guardado: {0}", articulo.Save());
@@ -49,7 +49,6 @@ class Program
         modelos.Carga(true);
         foreach (Modelo modelo in modelos)
         {
-            modelo.CargaEntidades();
             Console.WriteLine("Modelo {0} {1}: acabados {2}; perfiles 2D {3}", modelo.Codigo, modelo.Referencia,
                 string.Join(", ", modelos.AcabadosModelo(modelo.Rank).Select(a => a.Codigo + " " + a.Referencia)), modelo.Entidades2D.Count);
         }

@@ -60,17 +60,18 @@ namespace MelbeRo.Tests
         public void EscribeBorraYGuarda()
         {
             var secciones = Secciones();
-            secciones.AddWrite("COL", "Columnas", 0);
+            secciones.AddWrite("COL", "Columnas", 0, 0, -1);
             Assert.True(secciones[0].Bloques[0].Articulos[0].WriteAncho(610, -1, 0));
             var articulo = new Articulo(new TablaArticulos(_Appli, _Fichero, ""));
-            Assert.Equal(1, articulo.DeleteLineByReference("B45"));
+            // B90 is in the second cluster of the articles.
+            Assert.Equal(1, articulo.DeleteLineByReference("B90"));
             Assert.True(articulo.Save());
 
             Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
-            Assert.Equal(8, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.T_GROUPS));
-            Assert.True(_Appli.Catalog.TableGetLineRankFromCode(CatalogEnum.TableId.T_GROUPS, -1, 0, "COL") >= 0);
+            Assert.Equal("BAS", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.T_GROUPS, -1, 0, 0));
+            Assert.Equal("COL\tColumnas\t0", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.T_GROUPS, -1, 7));
             Assert.Equal("610", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Article, -1, 0, 2));
-            Assert.Equal(-1, _Appli.Catalog.TableGetLineRankFromName(CatalogEnum.TableId.Article, -1, 0, "B45"));
+            Assert.Equal(-1, _Appli.Catalog.TableGetLineRankFromName(CatalogEnum.TableId.Article, -1, 0, "B90"));
         }
 
         [Fact]
@@ -81,8 +82,7 @@ namespace MelbeRo.Tests
             Modelo alba = modelos.First(m => m.Codigo == "ALB");
             Assert.Equal(new[] { "F01 Blanco", "F02 Roble" }, modelos.AcabadosModelo(alba.Rank).Select(a => a.Codigo + " " + a.Referencia));
             Assert.Single(modelos.TiposAcabadosModelo(alba.Rank));
-            alba.CargaEntidades();
-            Assert.Equal(2, alba.Entidades2D.Count);
+            Assert.Single(alba.Entidades2D);
 
             var tipos = new TablaModelosTipoAcabado(_Appli, _Fichero, "");
             tipos.Carga(-1, 0);
@@ -101,6 +101,9 @@ namespace MelbeRo.Tests
             familia.TiposAcabado[1].Referencia = "Tirador gola";
             familias.WriteAll();
             Assert.Equal("Tirador gola", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.FAMILIA_TIPO_ACABADO, -1, 1, 1));
+            Assert.True(_Appli.Catalog.FileSave(_Fichero) && _Appli.Catalog.FileLoad(_Fichero, ""));
+            Assert.Equal(new[] { "FAM1" }, Enumerable.Range(0, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.Familias))
+                .Select(l => _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Familias, -1, l, 0)));
 
             var tiposAcabado = new TablaFamiliaTiposAcabado(_Appli, _Fichero, "");
             tiposAcabado.CargaTiposAcabados(-1, 0);

@@ -53,11 +53,13 @@ namespace QuaneRix.Tests
         public void IniConfigRecurreALasLineasDeSuSeccion()
         {
             // "Clave = valor" is stored by IniData under "Clave ", so only the raw lines find it.
-            string ruta = Fichero("[Otra]\nRuta = otra\n[Config]\nRuta = c:\\datos\n");
+            string ruta = Fichero("[Otra]\nRuta = otra\n[Config]\nRuta = c:\\datos\nFalta = c\n");
             var config = new IniConfig(ruta);
 
             Assert.Equal(" c:\\datos", config.GetConfigValue("Ruta"));
             Assert.Equal(" otra", config.GetConfigValue("Otra", "Ruta"));
+            // The scan ends at the next section's header.
+            Assert.Equal("", config.GetConfigValue("Otra", "Falta"));
         }
 
         [Fact]

@@ -146,9 +146,12 @@ namespace MelbeRo.MobiScriptHelper
                         break;
 
                     case 1: /// Traducción basada en tabla de traducción
-                        // Selects the table's language only if present; the result is ignored, so
-                        // an unknown language leaves the previous selection in place.
-                        this._TablaTraduccion.ComprobarIdiomaTraduccion(this._LanguageDestino);
+                        // Selects the table's language only if present; without it nothing is translated.
+                        if (!this._TablaTraduccion.ComprobarIdiomaTraduccion(this._LanguageDestino))
+                        {
+                            this._Log.EscribirEnLog(String.Format("Idioma no encontrado en la tabla de traducción: {0}", this._LanguageDestino));
+                            break;
+                        }
                         this.TraducirTablaArticulos();
 
                         break;

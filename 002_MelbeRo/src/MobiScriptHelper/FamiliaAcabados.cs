@@ -670,7 +670,7 @@ namespace MelbeRo.MobiScriptHelper
                 }
                 else
                 {
-                    rankFamiliaAcabados = this.CurrentCatalog.TableGetClusterRankFromLineRank(CatalogEnum.TableId.FamiliasAcabados, line);
+                    rankFamiliaAcabados = this.CurrentCatalog.TableGetClusterRankFromLineRank(CatalogEnum.TableId.FamiliasAcabados, line + i);
                 }
 
                 // Loads o.Nb finishes starting at line 0 of the cluster that was found.

@@ -275,8 +275,6 @@ namespace MelbeRo.MobiScriptHelper
             // same cluster.
             Rank = clusterRank;// Hace que modifica en el cluster que le correponde
             
-            // DeleteLine(int) always uses rank 0, so the cluster rank stored just above is not the
-            // rank passed for this delete.
             return DeleteLine(lineRankFromCode);
         }
 
@@ -293,9 +291,12 @@ namespace MelbeRo.MobiScriptHelper
         {
             return this.DeleteLine(Rank, Line);
         }
+        /// <summary>
+        /// Borra la línea contada desde el principio de la tabla, en el cluster que la contiene.
+        /// </summary>
         public int DeleteLine( int line)
         {
-            return this.DeleteLine(0, line);
+            return this.DeleteLines(-1, line);
         }
 
         /// <summary>

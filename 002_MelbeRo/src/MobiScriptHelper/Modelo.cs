@@ -28,8 +28,7 @@ namespace MelbeRo.MobiScriptHelper
         {
             get
             {
-                // Requires a match above rank 0, so a model found at rank 0 gets an empty list.
-                if(CurrentCatalog.TableGetLineRankFromCode(IdTabla, 0, -1, _Codigo, false) > 0)
+                if(CurrentCatalog.TableGetLineRankFromCode(IdTabla, 0, -1, _Codigo, false) >= 0)
                     return _Parent.AcabadosModelo(_Codigo);
                 else
                     return new List<ModeloAcabado>();
@@ -243,8 +242,8 @@ namespace MelbeRo.MobiScriptHelper
         #endregion Write por columna
 
         /// <summary>
-        /// Runs the code lookup with rank -1 and line 0, then deletes through DeleteLine(int),
-        /// which always uses rank 0.
+        /// Runs the code lookup with rank -1 and line 0, then deletes through DeleteLine(int), in
+        /// the cluster of the line found.
         /// </summary>
         public int DeleteByCode()
         {

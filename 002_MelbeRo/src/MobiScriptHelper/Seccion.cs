@@ -156,7 +156,7 @@ namespace MelbeRo.MobiScriptHelper
                 _Parent.Rank = InsertLine(rank, line);
                 Rank = _Parent.Rank;
             }
-            return Write(_Parent.Rank, line,insert);
+            return Write(rank, _Parent.Rank, insert);
         }
 
         /// <summary>

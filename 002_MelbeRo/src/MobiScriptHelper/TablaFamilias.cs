@@ -130,8 +130,8 @@ namespace MelbeRo.MobiScriptHelper
         }
 
         /// <summary>
-        /// A rank of 0 or more replaces the stored Rank before writing. Each family is written with
-        /// Rank as the first argument and 0 as the second.
+        /// A rank of 0 or more replaces the stored Rank before writing. Each family is written back
+        /// to its own row.
         /// </summary>
         public void WriteAll(int rank = -1)
         {
@@ -139,7 +139,7 @@ namespace MelbeRo.MobiScriptHelper
                 this.Rank = rank;
             foreach(Familia familia in this)
             {
-                familia.WriteByReferencia(this.Rank, 0);
+                familia.Write(-1, familia.Rank);
                 foreach (FamiliaTipoAcabado tipoacabado in familia.TiposAcabado)
                 {
                     // Cada tipo de acabado vuelve a la línea de la que Familia.CargaTiposAcabados lo lee.

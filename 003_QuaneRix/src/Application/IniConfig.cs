@@ -85,6 +85,10 @@ namespace QuaneRix.Application
                         {
                             reset = true;
                         }
+                        else if (reset && line.Trim().StartsWith("["))
+                        {
+                            break;
+                        }
 
                         if (reset)
                         {
