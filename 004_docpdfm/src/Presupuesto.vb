@@ -110,15 +110,18 @@ Public Class Presupuesto
 		Dim section As Section = Me._PdfDocument.AddSection()
 
 		Dim headerPrimary As HeaderFooter = section.Headers.Primary
-		Dim image As Shapes.Image = headerPrimary.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenLogo))
-		image.Height = "1.5cm"
-		image.LockAspectRatio = True
-		image.RelativeVertical = Shapes.RelativeVertical.Line
-		image.RelativeHorizontal = Shapes.RelativeHorizontal.Margin
-		image.Top = Shapes.ShapePosition.Top
-		image.Left = Shapes.ShapePosition.Right
-		' Wrap Through keeps the logo from pushing the header frame aside.
-		image.WrapFormat.Style = Shapes.WrapStyle.Through
+		' A missing image leaves its place empty and does not stop the document.
+		If System.IO.File.Exists(GlobalesVariables.GImagenLogo) Then
+			Dim image As Shapes.Image = headerPrimary.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenLogo))
+			image.Height = "1.5cm"
+			image.LockAspectRatio = True
+			image.RelativeVertical = Shapes.RelativeVertical.Line
+			image.RelativeHorizontal = Shapes.RelativeHorizontal.Margin
+			image.Top = Shapes.ShapePosition.Top
+			image.Left = Shapes.ShapePosition.Right
+			' Wrap Through keeps the logo from pushing the header frame aside.
+			image.WrapFormat.Style = Shapes.WrapStyle.Through
+		End If
 
 		section.PageSetup.TopMargin = New Unit(3, UnitType.Centimeter)
 		section.PageSetup.LeftMargin = New Unit(1, UnitType.Centimeter)
@@ -167,12 +170,14 @@ Public Class Presupuesto
 		paragraph.Format.SpaceAfter = "1cm"
 
 
-		Dim imageFromScene As Shapes.Image = section.AddParagraph.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenFromScene))
-		imageFromScene.Width = "18cm"
-		imageFromScene.RelativeVertical = Shapes.RelativeVertical.Line
-		imageFromScene.RelativeHorizontal = Shapes.RelativeHorizontal.Margin
-		imageFromScene.Top = Shapes.ShapePosition.Center
-		imageFromScene.Left = Shapes.ShapePosition.Center
+		If System.IO.File.Exists(GlobalesVariables.GImagenFromScene) Then
+			Dim imageFromScene As Shapes.Image = section.AddParagraph.AddImage(ImageSource.FromFile(GlobalesVariables.GImagenFromScene))
+			imageFromScene.Width = "18cm"
+			imageFromScene.RelativeVertical = Shapes.RelativeVertical.Line
+			imageFromScene.RelativeHorizontal = Shapes.RelativeHorizontal.Margin
+			imageFromScene.Top = Shapes.ShapePosition.Center
+			imageFromScene.Left = Shapes.ShapePosition.Center
+		End If
 
 		' Pagina presupuesto
 		section = Me._PdfDocument.AddSection()

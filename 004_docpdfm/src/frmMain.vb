@@ -256,9 +256,6 @@ Public Class frmMain
 
             'Guardamos en fichero interno del reporte el logo de la empresa
             Dim imagenLogo As String = Path.GetFileName(fileOpen.FileName)
-            ' Only the file name is stored. The image itself is copied into the executable folder
-            ' and always looked up relative to it.
-            iniFile.Write("FileLogo", imagenLogo, "DocPdfInternal")
 
             'Copiamos el fichero de imagen elegdo al del ejecutable con el nombre que hemos configurado
 
@@ -270,11 +267,15 @@ Public Class frmMain
             End If
 
             ' Both checks must be taken before any file is deleted or copied. The old logo is
-            ' removed only when it is not the default logopdf.jpg and the new image is not already
-            ' the file in the executable folder.
-            Dim borrarLogo As Boolean = LogoAntiguo <> "logopdf.jpg" And fileOpen.FileName <> GlobalesVariables.ExecutablePath + imagenLogo
+            ' removed only when the change is accepted, it is not the default logopdf.jpg and the
+            ' new image is not already the file in the executable folder.
+            Dim borrarLogo As Boolean = respuesta And LogoAntiguo <> "logopdf.jpg" And fileOpen.FileName <> GlobalesVariables.ExecutablePath + imagenLogo
 
             If respuesta Then
+
+                ' Only the file name is stored. The image itself is copied into the executable folder
+                ' and always looked up relative to it.
+                iniFile.Write("FileLogo", imagenLogo, "DocPdfInternal")
 
                 'si existia un fichero con el mismo nombre lo borramos para sobreescibirlo
                 If existeArchivo Then

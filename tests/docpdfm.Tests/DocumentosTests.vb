@@ -39,6 +39,21 @@ Public Class DocumentosTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SinImagenDelDisenoSeHacenElPresupuestoYElPedido()
+        PreparaIni()
+        PreparaEscena()
+        GlobalesVariables.GImagenFromScene = ""
+        Dim pedidos As String = GlobalesVariables.ExecutablePath + "Orders" + Path.DirectorySeparatorChar
+        For Each fichero In {"Pre_García; cocina.pdf", "Ped_García; cocina.pdf"}
+            File.Delete(pedidos + fichero)
+        Next
+        Using frm As New frmMain()
+            Assert.Equal("PRESUPUESTO", Parametro(Genera(frm, "btnGenerarPresupuesto", "Pre_García; cocina.pdf"), "Titulo"))
+            Assert.Equal("PEDIDO", Parametro(Genera(frm, "btnGenerarPedido", "Ped_García; cocina.pdf"), "Titulo"))
+        End Using
+    End Sub
+
     Private Shared Function DesdeElHost(ByVal unidad As String) As KD.SDK.Appli
         Dim appli As New KD.SDK.Appli()
         appli.Scene.FileImportXML(PreparaEscena())

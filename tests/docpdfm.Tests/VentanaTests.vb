@@ -88,18 +88,23 @@ Public Class VentanaTests
     <Fact>
     Public Sub CambiaLaContrasena()
         Dim ini = PreparaIni()
+        Call New IniFile(ini).Write("ClaveIni", Cifra("secreta"), "DocPdfInternal")
         Using frm As New frmMain(), dialogos As New Dialogos()
             dialogos.Responde = Sub(f)
                                     Dim cajas = f.Controls.OfType(Of TextBox).ToList()
-                                    cajas(0).Text = "nueva"
-                                    cajas(1).Text = "distinta"
-                                    CType(f.AcceptButton, Button).PerformClick()
+                                    cajas(0).Text = "otra"
                                     cajas(1).Text = "nueva"
+                                    cajas(2).Text = "nueva"
+                                    CType(f.AcceptButton, Button).PerformClick()
+                                    cajas(0).Text = "secreta"
+                                    cajas(2).Text = "distinta"
+                                    CType(f.AcceptButton, Button).PerformClick()
+                                    cajas(2).Text = "nueva"
                                     CType(f.AcceptButton, Button).PerformClick()
                                 End Sub
             frm.Show()
             Pulsa(frm, "tpConfiguracionPedido", "btnChangePassPed")
-            Assert.Equal({"Las contraseñas no coinciden"}, dialogos.Mensajes)
+            Assert.Equal({"CONTRASEÑA incorrecta", "Las contraseñas no coinciden"}, dialogos.Mensajes)
             Assert.Equal(Cifra("nueva"), New IniFile(ini).Read("ClaveIni", "DocPdfInternal"))
             Ctrl(Of TextBox)(frm, "tbPasswordPed").Text = "nueva"
             Pulsa(frm, "tpConfiguracionPedido", "btnAceptarPassPed")
