@@ -233,6 +233,14 @@ namespace BriroNia.Tests
                     new Plugin(_Appli).MedidasEncastre(0);
                 }
                 Assert.Equal("Translate", enlace);
+
+                // The beam dialog's texts reach the file the translator edits.
+                using (var dialogos = new Dialogos())
+                {
+                    dialogos.Responde = f => Dialogos.Control<Button>(f, "bSalir").PerformClick();
+                    new Plugin(_Appli).MedidasViga(0);
+                }
+                Assert.Contains("Colocación de medidas de corte de viga", new Translations("ESP", null, Config.PathTranslation).ValoresBase);
             }
             finally
             {
