@@ -11,8 +11,9 @@
 // token that the new script adds (unless a child already has that block code) and removes a
 // child of each token it drops. A placed block takes from the catalogue loaded in the session
 // its block code, its first article's reference (Reference and KeyRef), that article's price
-// (column 2 of the price table, PurchasePrice) and the block's description, and is marked as the plug-in reads a block placed by a script: OI_CUSTOM_INFO4
-// "1" (placed by the program) and OI_CUSTOM_INTEGER15 "1" (active).
+// (column 2 of the price table, PurchasePrice) and the block's description, and is marked as
+// the plug-in reads a block placed by a script: OI_CUSTOM_INFO4 "1" (placed by the program) and
+// OI_CUSTOM_INTEGER15 "1" (active).
 using System;
 using System.Collections.Generic;
 using System.Globalization;

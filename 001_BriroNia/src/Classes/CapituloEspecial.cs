@@ -923,9 +923,9 @@ namespace BriroNia.Classes
                 }
             }
 
-            // An empty group gives no special. Each group gives at most one article. After that, a recess combination takes
+            // Each group gives at most one article. After that, a recess combination takes
             // priority over a plain combination, and the plain combination is applied only when
-            // the item has no recess.
+            // the item has no recess. An empty group gives no special.
             bloquesEspeciales.RemoveAll(b => b.Count == 0);
             if (bloquesEspeciales.Count > 0)
             {
