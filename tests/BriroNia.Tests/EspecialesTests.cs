@@ -16,11 +16,11 @@ namespace BriroNia.Tests
         {
         }
 
-        private EspecialesTests(System.Func<string, string> cambia)
+        private EspecialesTests(System.Func<string, string> cambia, System.Func<string, string> cambiaCatalogo = null)
         {
             string catalogos = QuaneRix.Application.Environment.Location + "Catalogs";
             Directory.CreateDirectory(catalogos);
-            File.Copy(Path.Combine("data", "cocina.cat"), Path.Combine(catalogos, "cocina.cat"), true);
+            File.WriteAllText(Path.Combine(catalogos, "cocina.cat"), (cambiaCatalogo ?? (c => c))(File.ReadAllText(Path.Combine("data", "cocina.cat"))));
             string escena = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
             File.WriteAllText(escena, cambia(File.ReadAllText(Path.Combine("data", "scene.xml")))
                 .Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>650</Dx><Dy>580</Dy>").Replace("<Layer Code=\"1\"/>", "<Layer Code=\"3\"/>"));
@@ -53,6 +53,11 @@ namespace BriroNia.Tests
             SpecialOperationInvoke.AppliKD = _Appli;
             Assert.True(SpecialOperationInvoke.CheckAndRestoreInfoPrice(6));
             Assert.Equal("52", _Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
+
+            // A price with decimals: 30 % of 40.5 plus 40.5.
+            var t = new EspecialesTests(s => s, c => c.Replace("row\tESPN30#1\tI\t40\t", "row\tESPN30#1\tI\t40.5\t"));
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.Equal("52.65", t._Appli.Scene.ObjectGetInfo(6, SceneEnum.ObjectInfo.OI_CST_STR_7));
         }
 
         [Fact]
@@ -65,6 +70,38 @@ namespace BriroNia.Tests
             Assert.DoesNotContain("&N__B", script);
             Assert.Equal(new[] { "CAJ", "CMB2" }, Enumerable.Range(0, t._Appli.Scene.ObjectGetChildrenNb(1, false))
                 .Select(i => t._Appli.Scene.ObjectGetInfo(t._Appli.Scene.ObjectGetChildId(1, i, false), SceneEnum.ObjectInfo.OI_BLOCKCODE)));
+        }
+
+        [Fact]
+        public void QuitarUnEspecialDejaOtroCodigoQueEmpiezaIgualYLaCombinacionVaSeparada()
+        {
+            var t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>600</Dx><Dy>580</Dy>")
+                .Replace("<ItemId>1</ItemId>", "<ItemId>1</ItemId><Script> &amp;N__B &amp;N__B2</Script>"));
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.Equal(" &N__B2", t._Appli.Scene.ObjectGetScript(1));
+
+            // A wider and deeper cabinet with a door front, whose width special has no operation:
+            // the depth special's door-cut mark follows the specials that the combination replaces.
+            t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>650</Dx><Dy>600</Dy>")
+                .Replace("<ItemId>1</ItemId>", "<ItemId>1</ItemId><Script>_1PH </Script>"), c => c.Replace("ESPN30#1", "ESPN30"));
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.EndsWith(" &_STOSAREC &CMB2", t._Appli.Scene.ObjectGetScript(1));
+        }
+
+        [Fact]
+        public void UnEspecialDeAnchoYFondoSustituyeAlDeFondo()
+        {
+            // The catalogue also has a width-and-depth special; the cabinet, with no recess and
+            // deeper, gets the depth special, and then, also wider, the width-and-depth one in its
+            // place.
+            var t = new EspecialesTests(s => s.Replace("<Dx>600</Dx><Dy>560</Dy>", "<Dx>600</Dx><Dy>600</Dy>").Replace("<BlockCode>CAJ</BlockCode>", "<BlockCode>ZOC</BlockCode>"),
+                c => c.Replace("row\tCMB1", "row\tNR_B\tNR_B\tEspecial ancho fondo bajo\t1\t0\t0\t0\t\tEspecial en ancho y fondo\nrow\tCMB1")
+                    .Replace("row\tESPR56#2\tI\t600\t560\t720\t92\tE9\t6", "row\tESPR56#2\tI\t600\t560\t720\t92\tE9\t6\nrow\tESPNR#1\tI\t600\t560\t720\t93\tE9\t6"));
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.EndsWith(" &R__B", t._Appli.Scene.ObjectGetScript(1));
+            t._Appli.Scene.ObjectSetInfo(1, "650", SceneEnum.ObjectInfo.Width);
+            Assert.True(new Plugin(t._Appli).ColocarEspeciales(0));
+            Assert.Equal(new[] { "&NR_B" }, t._Appli.Scene.ObjectGetScript(1).Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries));
         }
 
         [Fact]
@@ -115,6 +152,21 @@ namespace BriroNia.Tests
             Assert.True(estado.ComponenteColocado(1, 6, anterior));
             Assert.True(estado.ComponenteColocado(1, 7, anterior));
             Assert.False(estado.ComponenteColocado(1, 8, anterior));
+        }
+
+        [Fact]
+        public void ElEstadoGuardadoSeBuscaYSeBorraPorSusEntradas()
+        {
+            var estado = new SceneCustomInfoState(_Appli);
+            _Appli.Scene.SceneSetCustomInfo("1@ESPN30#1--N__B--6-#-ESPR56#2--R__B--7@Cajeo izquierdo", "vESP10_1");
+            Assert.True(estado.ExistsComponentByRefCode(1, "ESPN30#1"));
+            Assert.Equal(new[] { "ESPN30#1", "ESPR56#2" }, estado.ListaReferencias(1));
+            estado.DeleteComponentFromState(1, "ESPR56#2");
+            Assert.Equal("1@ESPN30#1--N__B--6@Cajeo izquierdo", estado.GetObjectStateInCustomInfo(1));
+            Assert.Equal("Cajeo izquierdo", estado.ObjectStateDescriptionCajeo(1));
+            _Appli.Scene.SceneSetCustomInfo("1@ESPN30#1--N__B--6-#-ESPR56#2--R__B--7", "vESP10_1");
+            estado.DeleteComponentFromState(1, "ESPN30#1");
+            Assert.Equal("1@ESPR56#2--R__B--7", estado.GetObjectStateInCustomInfo(1));
         }
 
         [Fact]

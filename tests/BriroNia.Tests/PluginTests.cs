@@ -134,6 +134,29 @@ namespace BriroNia.Tests
             Assert.Equal(new[] { 120, 80, 0 }, new[] { l, p2, dt });
         }
 
+        [Fact]
+        public void LaDiagonalSeReabreEnSuLadoYLasMedidasPasanAlOtroLado()
+        {
+            _Appli.Scene.ObjectSetInfo(2, "Cajeo izquierdo Chaflán Derecho" + Environment.NewLine + " - Costado izquierdo: 400"
+                + Environment.NewLine + " - Costado derecho: 300", SceneEnum.ObjectInfo.OI_CUSTOM_STRING10);
+            string lado = null;
+            Dictionary<string, string> leidos = null;
+            using (var dialogos = new Dialogos())
+            {
+                dialogos.Responde = f =>
+                {
+                    var cajeo = Dialogos.Control<ComboBox>(f, "cbTipoDeCajeo");
+                    lado = (string)cajeo.SelectedItem;
+                    cajeo.SelectedIndex = 0;
+                    leidos = Lee(f, new[] { "tbDiagLI", "tbDiagLD" });
+                    Dialogos.Control<Button>(f, "bSalir").PerformClick();
+                };
+                Assert.False(new Plugin(_Appli).MedidasDiagonal(0));
+            }
+            Assert.Equal("Chaflán derecho", lado);
+            Assert.Equal(new Dictionary<string, string> { { "tbDiagLI", "400" }, { "tbDiagLD", "300" } }, leidos);
+        }
+
         /// <summary>
         /// Opens the dialog, lets the action read or write it, and saves.
         /// </summary>

@@ -37,6 +37,17 @@ namespace BriroNia.Tests
             diagonal.LD = 400;
             Assert.True(diagonal.DatosValidos(out msj));
             Assert.Equal(-1, msj);
+            // A left side too long is not passed by a right side that fits, nor sides that only
+            // reach the diagonal.
+            diagonal.LI = 700;
+            Assert.False(diagonal.DatosValidos(out msj));
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONALLILDBIG_INT, msj);
+            diagonal.LI = 200;
+            Assert.False(diagonal.DatosValidos(out msj));
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONAL_INT, msj);
+            var derecho = new ucMedidasDiagonalCD("600") { CI = 600, CD = 300, D = 600 };
+            Assert.False(derecho.DatosValidos(out msj));
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONALLILDBIG_INT, msj);
         }
 
         [Fact]

@@ -3,6 +3,7 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
+using System.Text.RegularExpressions;
 using BriroNia.Utils;
 using QuaneRix;
 using MelbeRo;
@@ -24,9 +25,18 @@ namespace BriroNia.Classes
     {
         /// <summary>
         /// Leading space and ampersand: the script token for a special block. It is looked for as a
-        /// substring to avoid adding the same block twice.
+        /// whole word to avoid adding the same block twice.
         /// </summary>
         private const string PLANTILLA_COLOCA_ESPECIAL = " &{0}";
+
+        /// <summary>
+        /// Removes the token from the script as a whole word, so a longer code that starts with the
+        /// same text stays.
+        /// </summary>
+        private static string QuitaCodigo(string script, string token)
+        {
+            return Regex.Replace(script, Regex.Escape(token) + @"(?!\S)", "");
+        }
 
         #region MIEMBROS PRIVADOS
         private string _PathXml;
@@ -439,9 +449,9 @@ namespace BriroNia.Classes
                                     string dimz2 = this._Appli.Scene.ObjectGetInfo(idObject, SceneEnum.ObjectInfo.OI_CUSTOM3);
                                     
                                     // Removing the codes without their leading space leaves a
-                                    // stray space in the script; the combination is then appended
-                                    // only if missing.
-                                    script = script.Replace("&" + blockCode, "").Replace("&" + blockCode2, "");
+                                    // stray space in the script; the combination is then appended,
+                                    // with its own space, only if missing.
+                                    script = QuitaCodigo(QuitaCodigo(script, "&" + blockCode), "&" + blockCode2);
 
                                     string codigoCombinacionNuevaColocada = blo.Codigo;
 
@@ -452,7 +462,7 @@ namespace BriroNia.Classes
 
                                     if (!script.Contains("&" + codigoCombinacionNuevaColocada))
                                     {
-                                        script = script + "&" + codigoCombinacionNuevaColocada;
+                                        script = script + string.Format(PLANTILLA_COLOCA_ESPECIAL, codigoCombinacionNuevaColocada);
                                     }
 
                                     SpecialSetScript(idObject, script, referencia2, dimx2, dimy2, dimz2);
@@ -563,7 +573,7 @@ namespace BriroNia.Classes
                         string plantilla = string.Format(PLANTILLA_COLOCA_ESPECIAL, art.TablaArticulosPadre.BloquePadre.Codigo);
 
                         //Comprobamos que no está ya colocado
-                        if (!script.Contains(plantilla))
+                        if (!Regex.IsMatch(script, Regex.Escape(plantilla) + @"(?!\S)"))
                         {
                             script = script + string.Format(PLANTILLA_COLOCA_ESPECIAL, art.TablaArticulosPadre.BloquePadre.Codigo);
                         }
@@ -614,7 +624,7 @@ namespace BriroNia.Classes
                         //Comprobar  en la lista del comparador
                         if (comparer.EliminaEspecial(bloque.Codigo))
                         {
-                            script = script.Replace(codigoBloque, "");
+                            script = QuitaCodigo(script, codigoBloque);
                             SpecialSetScript(idObject, script, referencia, dimx, dimy, dimz);
                             //Colocarmos puerta o cajeo para el especial
                             if (_CapituloEspecial.BloquesCajeosCombinados.Where(x => x.Codigo == bloque.Codigo).Any())
@@ -625,7 +635,7 @@ namespace BriroNia.Classes
                         }
                         else if (_CapituloEspecial.BloquesCajeosCombinados.Where(x => x.Codigo == bloque.Codigo).Any())
                         {                            
-                            script = script.Replace(codigoBloque, "");
+                            script = QuitaCodigo(script, codigoBloque);
 
                             string plantillaScript = bloque.Script;
 
@@ -635,7 +645,7 @@ namespace BriroNia.Classes
                         }
                         else if (_CapituloEspecial.BloquesCombinaciones.Where(x => x.Codigo == bloque.Codigo).Any())
                         {
-                            script = script.Replace(codigoBloque, "");
+                            script = QuitaCodigo(script, codigoBloque);
                             SpecialSetScript(idObject, script, referencia, dimx, dimy, dimz);
                             ActivarCombinacion(true, idObject, bloque.Codigo);
                             result = true;

@@ -231,7 +231,7 @@ namespace BriroNia.Classes
         }
 
         /// <summary>
-        /// Computed once. When _Secciones is empty the cached value stays null, and .Value throws.
+        /// Computed once. When _Secciones is empty the cached value stays null, which reads as false.
         /// The StartsWith("N"), "L" and "R" tests alone already cover every other listed code.
         /// </summary>
         public bool EspecialesDefinidos
@@ -258,7 +258,7 @@ namespace BriroNia.Classes
                                                 _Secciones[0].Bloques.Where(x => x.Codigo == "R").Any(); //Bloques con especial de fondo y el tipo a default (suspendido)
                     }
                 }
-                return _EspecialesDefinidos.Value;
+                return _EspecialesDefinidos == null ? false : _EspecialesDefinidos.Value;
             }
         }
 

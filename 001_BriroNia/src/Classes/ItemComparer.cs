@@ -313,11 +313,10 @@ namespace BriroNia.Classes
                     this._TipoMueble = TIPO_MUEBLE_TERMINAL_STR;
                 }
 
-                // The drawer check is skipped for every recognised type except rincon chaflan,
-                // costado and regleta. For a rincon chaflan script that has drawers, the later
-                // drawer assignment replaces "RC" with "C".
+                // The drawer check is skipped for every recognised type except costado and
+                // regleta.
                 if (!esRincon && //No puede ser rincon
-                    !esTerminal && //No puede ser termina
+                    !esChaflanAlto && //No puede ser rincon chaflan
                     !esSobreEncimera && //No puede ser sobre encimera
                     !esChaflan && //No puede ser chaflan
                     !esTerminal && //No puede ser terminal
@@ -572,9 +571,9 @@ namespace BriroNia.Classes
             get
             {
                 if (this._Item == null || this._Articulo == null) return false;
-                // Height is excluded only by the full-size rule and the height-plus-depth rule.
-                // Width-plus-height is not checked here.
-                return this._Item.Alto != this._Articulo.Altura && !this.EspecialAnchoAltoFondo && !this.EspecialAltoFondo;
+                // Height is excluded by the full-size rule and by each combined rule that includes
+                // height.
+                return this._Item.Alto != this._Articulo.Altura && !this.EspecialAnchoAltoFondo && !this.EspecialAltoFondo && !this.EspecialAnchoAlto;
             }
         }
 
@@ -586,9 +585,9 @@ namespace BriroNia.Classes
             get
             {
                 if (this._Item == null || this._Articulo == null) return false;
-                // Depth is excluded only by the full-size rule and the height-plus-depth rule.
-                // Width-plus-depth is not checked here.
-                return this._Item.Fondo != this._Articulo.Profundidad && !this.EspecialAnchoAltoFondo && !this.EspecialAltoFondo;
+                // Depth is excluded by the full-size rule and by each combined rule that includes
+                // depth.
+                return this._Item.Fondo != this._Articulo.Profundidad && !this.EspecialAnchoAltoFondo && !this.EspecialAltoFondo && !this.EspecialAnchoFondo;
             }
         }
 

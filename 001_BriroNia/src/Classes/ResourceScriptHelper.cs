@@ -71,14 +71,13 @@ namespace BriroNia.Classes
                 {
                     for (int i = 0; i < lines.Count; i++)
                     {
-                        // Replace strips every occurrence of "key=", including any inside the
-                        // value.
-                        value = value + lines[i].Replace(data + "=", "") + Environment.NewLine;
+                        // Only the leading "key=" is stripped.
+                        value = value + lines[i].Substring(data.Length + 1) + Environment.NewLine;
                     }
                 }
                 else if (lines.Count == 1)
                 {
-                    value = lines[0].Replace(data + "=", "");
+                    value = lines[0].Substring(data.Length + 1);
                 }
             }
 

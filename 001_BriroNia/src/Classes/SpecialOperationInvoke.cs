@@ -213,7 +213,11 @@ namespace BriroNia.Classes
         {
             bool result = false;
             string state = GetObjectStateInCustomInfo(idObject);
-            string[] components = state.Split(new string[] { STRING_STATE_SEP }, StringSplitOptions.None);
+            // Only the entries of "id@entries@note" are searched; the id and the note are written
+            // back around them.
+            string[] partes = state.Split(new string[] { "@" }, StringSplitOptions.None);
+            int iEntradas = partes.Length > 1 ? 1 : 0;
+            string[] components = partes[iEntradas].Split(new string[] { STRING_STATE_SEP }, StringSplitOptions.None);
             int rank = 0;
             bool found = false;
             // The position of the first entry matching the reference becomes the rank to drop.
@@ -259,6 +263,8 @@ namespace BriroNia.Classes
                     {
                         state = state.Substring(0, state.Length - (STRING_STATE_SEP.Length));
                     }
+                    partes[iEntradas] = state;
+                    state = string.Join("@", partes);
                 }
             }
             // Written back even when nothing matched. In that case the stored text is unchanged.
@@ -283,7 +289,8 @@ namespace BriroNia.Classes
         /// </summary>
         private int CheckExistsComponenteByRefCode(int idObject, string referencia)
         {
-            string state = GetObjectStateInCustomInfo(idObject);
+            string[] partes = GetObjectStateInCustomInfo(idObject).Split(new string[] { "@" }, StringSplitOptions.None);
+            string state = partes[partes.Length > 1 ? 1 : 0];
             string[] components = state.Split(new string[] { STRING_STATE_SEP }, StringSplitOptions.None);
             int rank = 0;
             bool found = false;
@@ -364,7 +371,8 @@ namespace BriroNia.Classes
             if (_ListaReferencias == null)
                 _ListaReferencias = new List<string>();
             _ListaReferencias.Clear();
-            string state = GetObjectStateInCustomInfo(idObject);
+            string[] partes = GetObjectStateInCustomInfo(idObject).Split(new string[] { "@" }, StringSplitOptions.None);
+            string state = partes[partes.Length > 1 ? 1 : 0];
             var lista = state.Split(new string[] { SceneCustomInfoState.STRING_STATE_SEP }, StringSplitOptions.None);
             foreach (string st in lista)
             {
@@ -843,12 +851,12 @@ namespace BriroNia.Classes
         public double CalculoPrecioPorcentajeMasPuntos(KD.SDK.Appli appli, int idObjetoPadre, int idObjetoEspecial, double porcentaje)
         {
             string p = appli.Scene.ObjectGetInfo(idObjetoPadre, ObjectInfo.OI_CST_STR_7);
-            int priceP;
-            int.TryParse(p, out priceP);
+            double priceP;
+            double.TryParse(p, out priceP);
             var refSpe = appli.Scene.ObjectGetInfo(idObjetoEspecial, ObjectInfo.OI_CAT_REF);
             var idSpe = appli.Catalog.TableGetLineRankFromName(TableId.TId_ElementData, -1, 0, refSpe, false);
-            int priceSpe;
-            int.TryParse(appli.Catalog.TableGetLineInfo(TableId.TId_ElementData, -1, idSpe, 2), out priceSpe);
+            double priceSpe;
+            double.TryParse(appli.Catalog.TableGetLineInfo(TableId.TId_ElementData, -1, idSpe, 2), out priceSpe);
 
             double priceNewPadre;
 
@@ -858,7 +866,6 @@ namespace BriroNia.Classes
                 return 0;
 
             // Example: parent price 200, porcentaje 0.3 and catalog price 15 give 60 + 15 = 75.
-            // Both prices are parsed as int, so a decimal price reads as 0.
             return (priceP * porcentaje) + priceSpe;
         }
 
@@ -879,7 +886,7 @@ namespace BriroNia.Classes
 
     public class SpecialOperationInvokeException : System.Exception
     {
-        public SpecialOperationInvokeException(System.Exception ex)
+        public SpecialOperationInvokeException(System.Exception ex) : base(ex.Message, ex)
         { }
     }
 }

@@ -11,11 +11,11 @@ namespace BriroNia.CustomException
         {
         }
 
-        public SpecialArticleNotCreatedException(string message)
+        public SpecialArticleNotCreatedException(string message) : base(message)
         {
         }
 
-        public SpecialArticleNotCreatedException(Exception ex)
+        public SpecialArticleNotCreatedException(Exception ex) : base(ex.Message, ex)
         {
         }
     }

@@ -263,16 +263,15 @@ namespace BriroNia.Forms
             // An empty value means no side is stored, so the first side stays selected.
             if (tipoChaflan != "")
             {
-                // The stored side is normalised the same way as the combo items in CargarCombos,
-                // so IndexOf can match. A side with no matching item gives -1.
+                // The stored side is normalised the same way as the combo items in CargarCombos
+                // and matched ignoring case. A side with no matching item keeps the first side.
                 tipoChaflan = tipoChaflan.Trim().CapitalizaPrimeraLetra();
-                cbTipoDeCajeo.SelectedIndex = cbTipoDeCajeo.Items.IndexOf(tipoChaflan);
+                cbTipoDeCajeo.SelectedIndex = Math.Max(0, cbTipoDeCajeo.FindStringExact(tipoChaflan));
             }
             // This rebuilds the control for the final pair of selections.
             CargaControlTipoDeCasco();
             CargarImagenes();
-            // Measurements are loaded last because every rebuild replaces the control, and values
-            // set on an earlier control would be lost with it.
+            // Measurements are loaded last, into the control of the final pair of selections.
             CargarMedidasDiagonalDesdeDescripcion();           
         }
 
@@ -292,7 +291,9 @@ namespace BriroNia.Forms
         private void CargaControlTipoDeCasco()
         {
             // En función del valor seleccionado anteriormente, se pone un control u otro en 
-            // el Panel adecuado.
+            // el Panel adecuado. The measures of the control being replaced go to the new one.
+            int li = LI, ld = LD, d = D;
+            double ag = AG;
             pCargadorControlMedidasImagen.Controls.Clear();
             // At most one of the three controls is non-null once this method ends. The LI, LD, D
             // and AG properties rely on that.
@@ -310,17 +311,15 @@ namespace BriroNia.Forms
                             pCargadorControlMedidasImagen.Controls.Add(_CntrlDiagonalCI);
                             // El control se colocará en el centro del panel
                             _CntrlDiagonalCI.Location = pCargadorControlMedidasImagen.CenterControlInPanel(_CntrlDiagonalCI);
-                            // LI, LD and AG are read from the control just created, since the
-                            // other two are null at this point. Depth is passed as 0 for chamfer
-                            // carcasses.
-                            _CntrlDiagonalCI.EstablecerDimensiones(LI, LD, 0, AG);
+                            // Depth is passed as 0 for chamfer carcasses.
+                            _CntrlDiagonalCI.EstablecerDimensiones(li, ld, 0, ag);
                             break;
                         case CHAFLAN_DERECHO:
                             _CntrlDiagonalCD = new ucMedidasDiagonalCD(_AnchuraMueble, _Appli);
                             pCargadorControlMedidasImagen.Controls.Add(_CntrlDiagonalCD);
                             // El control se colocará en el centro del panel
                             _CntrlDiagonalCD.Location = pCargadorControlMedidasImagen.CenterControlInPanel(_CntrlDiagonalCD);
-                            _CntrlDiagonalCD.EstablecerDimensiones(LI, LD, 0, AG);
+                            _CntrlDiagonalCD.EstablecerDimensiones(li, ld, 0, ag);
                             break;
                         default:
                             break;
@@ -331,7 +330,7 @@ namespace BriroNia.Forms
                     pCargadorControlMedidasImagen.Controls.Add(_CntrlDiagonal);
                     // El control se colocará en el centro del panel
                     _CntrlDiagonal.Location = pCargadorControlMedidasImagen.CenterControlInPanel(_CntrlDiagonal);
-                    _CntrlDiagonal.EstablecerDimensiones(LI, LD, D, AG);
+                    _CntrlDiagonal.EstablecerDimensiones(li, ld, d, ag);
                     // The rincón carcass uses a single control whatever the side, so the side
                     // combo is locked.
                     cbTipoDeCajeo.Enabled = false;

@@ -210,7 +210,7 @@ namespace BriroNia.Forms.UserControls
                     {
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
                     }
-                    if (this.LI + this.LD < this.D)
+                    if (this.LI + this.LD <= this.D)
                     {
                         // This is checked after the size check, so it gives its own message, e.g.
                         // 200 + 300 < 600.
@@ -220,13 +220,13 @@ namespace BriroNia.Forms.UserControls
             
                 if (this.LD > 0)
                 {
-                    // When LD is positive, this result replaces the one from the left-side check.
-                    validos = (this.LI + this.LD > this.D && this.LD < this.D);
+                    // When LD is positive, this check must also pass, after the left-side one.
+                    validos &= (this.LI + this.LD > this.D && this.LD < this.D);
                     if (this.LD >= this.D)
                     {
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
                     }
-                    if (this.LI + this.LD < this.D)
+                    if (this.LI + this.LD <= this.D)
                     {
                         msjError = Constantes.MSJ_CALCULODIAGONAL_INT;
                     }

@@ -174,20 +174,19 @@ namespace BriroNia.Forms.UserControls
                 {
                     // Each side must be shorter than D, and both together longer than D.
                     datosOk = (this.CI + this.CD > this.D && this.CI < this.D);
-                    if (this.CI > this.D)
+                    if (this.CI >= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
-                    if (this.CI + this.CD < this.D)
+                    if (this.CI + this.CD <= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONAL_INT;
 
                 }
                 if (this.CD > 0)
                 {
-                    // datosOk is reassigned here, so the returned value is the result of this
-                    // check.
-                    datosOk = (this.CI + this.CD > this.D && this.CD < this.D);
-                    if (this.CD > this.D)
+                    // The returned value needs both this check and the one on CI.
+                    datosOk &= (this.CI + this.CD > this.D && this.CD < this.D);
+                    if (this.CD >= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
-                    if (this.CI + this.CD < this.D)
+                    if (this.CI + this.CD <= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONAL_INT;
                 }
             }

@@ -89,6 +89,8 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Utils.Config.PathImagesResources + "plantaEncastreCentralNeutro.jpg"))
             {
                 pbImagen.Image = Image.FromFile(Utils.Config.PathImagesResources + "plantaEncastreCentralNeutro.jpg");
+                // The image holds its file until it is disposed, with the control.
+                Disposed += (s, e) => pbImagen.Image.Dispose();
             }
         }
 

@@ -82,6 +82,8 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Utils.Config.PathImagesResources + "plantaEncastreCentralLAbiertaNeutro.jpg"))
             {
                 pbImagen.Image = Image.FromFile(Utils.Config.PathImagesResources + "plantaEncastreCentralLAbiertaNeutro.jpg");
+                // The image holds its file until it is disposed, with the control.
+                Disposed += (s, e) => pbImagen.Image.Dispose();
             }
         }
 

@@ -95,7 +95,10 @@ namespace BriroNia.Forms.UserControls
         {
             if (System.IO.File.Exists(Config.PathImagesResources + @"vigaEnAnchura.png"))
             {
+                this.pbImagen.Image.Dispose();
                 this.pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + @"vigaEnAnchura.png");
+                // The image holds its file until it is disposed, with the control.
+                Disposed += (s, e) => pbImagen.Image.Dispose();
             }
         }
 
