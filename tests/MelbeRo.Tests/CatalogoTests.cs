@@ -23,6 +23,15 @@ namespace MelbeRo.Tests
             Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
         }
 
+        /// <summary>
+        /// The catalogue file changed as given and open again.
+        /// </summary>
+        private void CambiaCatalogo(System.Func<string, string> cambia)
+        {
+            File.WriteAllText(_Fichero, cambia(File.ReadAllText(_Fichero)));
+            Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
+        }
+
         private TablaSecciones Secciones(bool precios = false)
         {
             var secciones = new TablaSecciones(_Appli, _Fichero, "");
@@ -44,6 +53,19 @@ namespace MelbeRo.Tests
             articulo.ReadByName("B90");
             Assert.Equal("12", articulo.Codigo);
             Assert.Equal("BAJ2", articulo.BloquePadre.Codigo);
+
+            // The blocks of every section, and the articles of the section last loaded.
+            var bloques = new TablaBloques(_Appli, _Fichero, "");
+            bloques.Carga();
+            Assert.Equal(new[] { "BAJ", "BAJ2", "ALT", "N__B" }, bloques.Take(4).Select(b => b.Codigo));
+            bloques.LoadByRank(0);
+            Assert.Equal(3, bloques.ListadoArticulos.Count);
+            bloques.LoadByRank(1);
+            Assert.Equal(new[] { "A40" }, bloques.ListadoArticulos.Select(a => a.Referencia));
+
+            // A reference in two sections belongs to the first.
+            CambiaCatalogo(c => c.Replace("row\tA40\tI\t400", "row\tB60\tI\t400"));
+            Assert.Equal("BAS", Secciones().RecuperaSeccionPorReferencia("B60").Codigo);
         }
 
         [Fact]
@@ -62,14 +84,20 @@ namespace MelbeRo.Tests
             var secciones = Secciones();
             secciones.AddWrite("COL", "Columnas", 0, 0, -1);
             Assert.True(secciones[0].Bloques[0].Articulos[0].WriteAncho(610, -1, 0));
-            var articulo = new Articulo(new TablaArticulos(_Appli, _Fichero, ""));
+            // A line past the end of the cluster is not written.
+            Assert.False(secciones[0].Bloques[0].Articulos[0].WriteAncho(610, 0, 9));
+            // A section written by its reference updates its line.
+            secciones.AddWrite("BAS", "Bajos", 3, 0, 0);
+            var articulo = new Articulo(new TablaArticulos(_Appli, _Fichero, "")) { Rank = -1, Line = -1 };
+            Assert.Equal(0, articulo.DeleteLine(-1, -1));
             // B90 is in the second cluster of the articles.
             Assert.Equal(1, articulo.DeleteLineByReference("B90"));
             Assert.True(articulo.Save());
 
             Assert.True(_Appli.Catalog.FileLoad(_Fichero, ""));
-            Assert.Equal("BAS", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.T_GROUPS, -1, 0, 0));
+            Assert.Equal("BAS\tBajos\t3", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.T_GROUPS, -1, 0));
             Assert.Equal("COL\tColumnas\t0", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.T_GROUPS, -1, 7));
+            Assert.Equal(8, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.T_GROUPS));
             Assert.Equal("610", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Article, -1, 0, 2));
             Assert.Equal(-1, _Appli.Catalog.TableGetLineRankFromName(CatalogEnum.TableId.Article, -1, 0, "B90"));
         }
@@ -87,6 +115,22 @@ namespace MelbeRo.Tests
             var tipos = new TablaModelosTipoAcabado(_Appli, _Fichero, "");
             tipos.Carga(-1, 0);
             Assert.Equal(new[] { 0, 1 }, tipos.Select(t => t.Rank));
+
+            // A model written by its reference updates its line.
+            modelos.AddWriteByReferencia("ALB", 1, "Alba", "", "Lacado mate", 1, "0");
+            Assert.Equal(new[] { "ALB", "NOR" }, Enumerable.Range(0, 2).Select(l => _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.MODELO, -1, l, 0)));
+            Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO));
+
+            // A model with two reference lines: the next model keeps its finishes.
+            CambiaCatalogo(c => c.Replace("table\tMODELO_REFERENCIA\t0\t0\ncluster\nrow\tALB", "table\tMODELO_REFERENCIA\t0\t0\ncluster\nrow\tALB\nrow\tALB2"));
+            modelos = new TablaModelos(_Appli, _Fichero, "");
+            modelos.Carga(true);
+            Assert.Equal(new[] { "F03" }, modelos.First(m => m.Codigo == "NOR").AcabadosModelo.Select(a => a.Codigo));
+
+            // A model written at a rank goes to that rank.
+            CambiaCatalogo(c => c.Replace("table\tMODELO\t2\t0\nrow\tALB", "table\tMODELO\t2\t0\ncluster\nrow\tALB").Replace("\nrow\tNOR\t1", "\ncluster\nrow\tNOR\t1"));
+            new TablaModelos(_Appli, _Fichero, "").AddWrite("NOR", 1, "Nórdico", "", "Roble", 1, "0", 1, 0);
+            Assert.Equal("ALB\t1\tAlba\tLacado", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.MODELO, 0, 0));
         }
 
         [Fact]
@@ -102,6 +146,7 @@ namespace MelbeRo.Tests
             familias.WriteAll();
             Assert.Equal("Tirador gola", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.FAMILIA_TIPO_ACABADO, -1, 1, 1));
             Assert.True(_Appli.Catalog.FileSave(_Fichero) && _Appli.Catalog.FileLoad(_Fichero, ""));
+            familias.AddWriteByReferencia("FAM1", "Frentes", 2);
             Assert.Equal(new[] { "FAM1" }, Enumerable.Range(0, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.Familias))
                 .Select(l => _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.Familias, -1, l, 0)));
 
@@ -117,6 +162,20 @@ namespace MelbeRo.Tests
             entidades.Carga(true);
             Assert.Equal(new[] { 1, 2 }, entidades.Select(e => e.Primitivas3D.Count));
             Assert.Equal(new[] { "TEX1", "TEX2" }, new TablaTexturas(_Appli, _Fichero, "", true).Select(t => t.Referencia));
+
+            // A primitive is written whole, also when the catalogue has the 3D calls line.
+            Primitiva3D caja = entidades[0].Primitivas3D[0];
+            caja.SentidoTransmitido = "D";
+            Assert.True(caja.Write(0, 0));
+            Assert.Equal("D", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.T_3DCODES, 0, 0, 8));
+            int linea = _Appli.Catalog.TableAddLines(CatalogEnum.TableId.TableIdEntity3d, 0, 1);
+            _Appli.Catalog.TableSetLineInfo(CatalogEnum.TableId.TableIdEntity3d, 0, linea, 0, "_3DPRIMCODES");
+            Assert.True(caja.Write(0, 0));
+            Assert.Equal("BOX", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.T_3DCODES, 0, 0, 0));
+
+            // A new entity goes to a line of its own.
+            entidades.AddWrite("ZOCALO", 100, 20, 150, 0, 0, 0, 0, 0, 0, 0, 0, 4, 0);
+            Assert.StartsWith("ZOCALO\t100\t20\t150", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.TableIdEntity3d, -1, 3));
         }
 
         [Fact]
@@ -125,6 +184,7 @@ namespace MelbeRo.Tests
             var dico = new MelbeRo.MobiScriptHelper.Dico(_Appli, new TablaArticulos(_Appli, _Fichero, ""), "EN", _Fichero,
                 Path.Combine(Path.GetTempPath(), "dico.log"), Path.Combine("data", "traducciones.txt"), new List<string>());
             Assert.Equal(new[] { "EN", "FR" }, dico.TablaTraduccion.Idiomas);
+            Assert.False(new TablaTraduccion("", _Appli.Catalog).ComprobarIdiomaTraduccion("EN"));
             dico.Traducir(1);
             _Appli.Catalog.FileLoad(_Fichero, "");
             Assert.Equal("Base unit", _Appli.Catalog.DicoGetStringFromKey("Mueble bajo de una puerta", "EN"));
@@ -150,6 +210,10 @@ namespace MelbeRo.Tests
             Assert.Equal("BAJ(W=600,P=580)", script.Principal);
             Assert.Equal(new[] { "BAJ(W=600,P=580)", "&ZOC" }, script.ScriptElems.Select(e => e.Script));
             Assert.Equal("BAJ(W=600,P=580,H=720) &ZOC", script.AddParam("H", "720"));
+
+            // A block split in its last two words, and one in three.
+            Assert.Equal(new[] { "ALT", "&ZOC(A=1, B=2)" }, new ScriptParser("ALT &ZOC(A=1, B=2)").ScriptElems.Select(e => e.Elem));
+            Assert.Equal("BAJ(W=600,P=580,H=720)", new ScriptParser("BAJ(W=600, P=580, H=720)").Principal);
         }
 
         [Fact]
@@ -157,6 +221,9 @@ namespace MelbeRo.Tests
         {
             var script = new ScriptParser("BAJ(W=600)");
             Assert.Equal("BAJ(W=600) @VAR(\"ANCHO\"=\"600\")", script.EstablecerValorVariable("BAJ(W=600) @VAR(\"ANCHO\"=\"600\")", "FONDO", "580"));
+            // A value at the very end of the script.
+            Assert.Equal("600", script.RecuperarValorVariable("BAJ @VAR(\"ANCHO\"=600", "ANCHO"));
+            Assert.Equal("BAJ @VAR(\"ANCHO\"=650", script.EstablecerValorVariable("BAJ @VAR(\"ANCHO\"=600", "ANCHO", "650"));
         }
 
         [Fact]

@@ -178,7 +178,7 @@ namespace MelbeRo.MobiScriptHelper
 
         /// <summary>
         /// Looks up the row by reference. When the result is 0 or less and column 0 does not match,
-        /// the inserted line becomes the rank passed to Write.
+        /// a line is inserted. The entity is written at the line found or inserted.
         /// </summary>
         public bool WriteByReferencia(int rank, int line)
         {
@@ -190,13 +190,13 @@ namespace MelbeRo.MobiScriptHelper
                     r = InsertLine(rank, line); 
                 }
             }
-            return Write(r, line);
+            return Write(rank, r);
         }
 
         /// <summary>
         /// Primitives are written even when a column write failed. Their result is ignored and only
-        /// the column result is returned. Primitive n goes to line n under the same rank, for
-        /// example the third primitive to line 2.
+        /// the column result is returned. Primitive n goes to line n of the primitives' cluster of
+        /// the entity's line, as Carga reads them: the third primitive to line 2.
         /// </summary>
         public bool Write(int rank, int line)
         {
@@ -210,7 +210,7 @@ namespace MelbeRo.MobiScriptHelper
                 int x = 0;
                 foreach(Primitiva3D primitiva in _Primitivas3D)
                 {
-                    primitiva.Write(rank, x++);
+                    primitiva.Write(line, x++);
                 }
             }
 

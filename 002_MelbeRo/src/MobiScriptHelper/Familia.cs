@@ -331,7 +331,7 @@ namespace MelbeRo.MobiScriptHelper
         public bool WriteByReferencia(int rank, int line)
         {
             int theFamiliasRank = LineRank(this.Referencia, rank, line);
-            if (theFamiliasRank <= 0 && ReadColumnString(theFamiliasRank, line, 0) !=this.Referencia)
+            if (theFamiliasRank <= 0 && ReadReferencia(theFamiliasRank, line) !=this.Referencia)
             {
                 theFamiliasRank = InsertLine(rank, line);
             }

@@ -312,10 +312,9 @@ namespace MelbeRo.MobiScriptHelper
             {
                 ret = this.DeleteLine(line > 0 ? line : Line);
             }
-            else if(!borrado && rank < 0)
+            else if(!borrado && rank < 0 && (Rank >= 0 || Line >= 0))
             {
-                // If the stored Rank and Line are both negative this branch calls DeleteLine()
-                // again and never returns, ending in a stack overflow.
+                // With the stored Rank and Line both negative, the else branch deletes instead.
                 ret = this.DeleteLine();
             }
             else
@@ -405,16 +404,15 @@ namespace MelbeRo.MobiScriptHelper
                     // with an empty table it becomes -1.
                     if (nLines <= rank)
                         rank = nLines -1;
-                    ret = InsertLines(rank, line) > 0;
+                    ret = InsertLines(rank, line) >= 0;
                 }
 
                 #endregion Debug                
             }
 
-            // Because of || the result is true whenever ret is true, even if the final
-            // TableSetLineInfo fails; CurrentCatalog is only null-checked here, after it has
-            // already been used above.
-            return (CurrentCatalog != null && CurrentCatalog.TableSetLineInfo(_IdTabla, rank, line, column, value) || ret);
+            // True only when the final TableSetLineInfo writes the value; CurrentCatalog is only
+            // null-checked here, after it has already been used above.
+            return (CurrentCatalog != null && CurrentCatalog.TableSetLineInfo(_IdTabla, rank, line, column, value) && ret);
         }
         
         /// <summary>

@@ -146,9 +146,9 @@ namespace MelbeRo.MobiScriptHelper
         public bool WriteByReferencia(int rank, int line)
         {
             int referenceLine = LineRank(Referencia, rank, line, true, false);
-            // Inserts when the lookup returns 0 or less and column 0 at that rank differs from the
-            // reference, although column 2 holds the reference.
-            if (referenceLine <= 0 && (ReadColumnString(referenceLine, line, 0)) != Referencia)
+            // Inserts when the lookup returns 0 or less and the reference column at that rank
+            // differs from the reference.
+            if (referenceLine <= 0 && (ReadReferencia(referenceLine, line)) != Referencia)
             {
                 referenceLine = InsertLine(rank, line);
             }

@@ -474,6 +474,8 @@ namespace MelbeRo.MobiScriptHelper
             isOk = isOk ? isOk2 : isOk;
             isOk2 = WriteSentido(rank, line);
             isOk = isOk ? isOk2 : isOk;
+            isOk2 = WriteSentidoTransmitido(rank, line);
+            isOk = isOk ? isOk2 : isOk;
             isOk2 = WriteAbiertoCerrado(rank, line);
             isOk = isOk ? isOk2 : isOk;
             isOk2 = WriteDetalle(rank, line);
@@ -558,13 +560,11 @@ namespace MelbeRo.MobiScriptHelper
             string ent3D = "";
 
             // A negative result means the entity line is absent, and then the code is written
-            // unchanged.
+            // unchanged, as is a code that is not a key of the index table.
             int row3 = CurrentCatalog.TableGetLineRankFromName(KD.SDK.CatalogEnum.TableId.T_3DENTITIES, -1, 0, ENTIDAD_LLAMADAS_3D, false);
-            if (row3 >= 0)
+            int ent;
+            if (row3 >= 0 && _ValoresIndiceEntidades3DProp.TryGetValue(codigo, out ent))
             {
-                // Throws KeyNotFoundException when the code is not a key of the index table and
-                // the entity line exists.
-                int ent = _ValoresIndiceEntidades3DProp[codigo];
                 ent3D = CurrentCatalog.TableGetLineInfo(KD.SDK.CatalogEnum.TableId.T_3DCODES, row3, ent, 0);
             }
 

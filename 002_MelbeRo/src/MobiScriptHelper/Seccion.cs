@@ -144,14 +144,14 @@ namespace MelbeRo.MobiScriptHelper
         }
         
         /// <summary>
-        /// Finds the row by reference; if the rank found is zero or less and column 0 of that row
-        /// does not hold the reference, a new line is inserted and its rank shared with both the
+        /// Finds the row by reference; if the rank found is zero or less and the reference column of
+        /// that row does not hold the reference, a new line is inserted and its rank shared with both the
         /// parent table and this item before all columns are written.
         /// </summary>
         public bool WriteByReferencia(int rank, int line,bool insert = false)
         {
             _Parent.Rank = LineRank(_Referencia, rank, line);
-            if (_Parent.Rank <= 0 && ReadColumnString(_Parent.Rank, line, 0) != _Referencia)
+            if (_Parent.Rank <= 0 && ReadReferencia(_Parent.Rank, line) != _Referencia)
             {
                 _Parent.Rank = InsertLine(rank, line);
                 Rank = _Parent.Rank;

@@ -86,12 +86,15 @@ namespace MelbeRo.MobiScriptHelper
         public void Carga()
         {
             int nSecc = _Catalog.TableGetLinesNb((KD.SDK.CatalogEnum.TableId)Tabla.Secciones, -1);
+            List<Bloque> bloques = new List<Bloque>();
             for (int rankSecc = 0; rankSecc < nSecc; rankSecc++)
             {
-                // Each call clears the list, so after the loop only the last section's blocks
-                // remain.
+                // Each call clears the list, so each section's blocks are kept aside.
                 this.LoadByRank(rankSecc);
+                bloques.AddRange(this);
             }
+            this.Clear();
+            this.AddRange(bloques);
         }
 
         /// <summary>
@@ -101,6 +104,7 @@ namespace MelbeRo.MobiScriptHelper
         public void LoadByRank(int rank, bool loadPrices = false)
         {
             this.Clear();
+            _ListadoArticulos = null;
             this.Rank = rank;
 
             int nBlocks = _Appli.Catalog.TableGetLinesNb((KD.SDK.CatalogEnum.TableId)Tabla.Bloques, rank);
@@ -157,8 +161,8 @@ namespace MelbeRo.MobiScriptHelper
                 {
                     _ListadoArticulos = new List<Articulo>();
                 }
-                // Built once from the blocks; it is not rebuilt after LoadByRank or Add while it
-                // holds items.
+                // Built once from the blocks, and again after LoadByRank; it is not rebuilt after
+                // Add while it holds items.
                 if (_ListadoArticulos.Count == 0)
                 {
                     foreach (Bloque item in this)

@@ -84,10 +84,10 @@ namespace MelbeRo.MobiScriptHelper
                 {
                     ma.Rank = 0;
                 }
-                // The model code comes from the first line of the same-rank MODELO_REFERENCIA
-                // cluster, read from column 0 of MODELO, which is what AcabadosModelo(string)
-                // matches on.
-                int modeloRank = _Catalog.TableGetFirstLineRankFromClusterRank(KD.SDK.CatalogEnum.TableId.MODELO_REFERENCIA, ma.Rank);
+                // The model code is column 0 of the model at the same rank as the finishes'
+                // cluster (one MODELO_REFERENCIA cluster a model), which is what
+                // AcabadosModelo(string) matches on.
+                int modeloRank = ma.Rank;
                 // ToString throws if the catalogue returns null for that cell.
                 string codigo = _Catalog.TableGetLineInfo(KD.SDK.CatalogEnum.TableId.MODELO, 0, modeloRank, 0).ToString();
                 ma.ModeloCodigo = codigo;

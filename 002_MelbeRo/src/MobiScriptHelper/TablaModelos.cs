@@ -123,8 +123,7 @@ namespace MelbeRo.MobiScriptHelper
             string script, string descripcion, int nb, string useModelPrices, int rank, int line)
         {
             Modelo m = new Modelo(codigo, grupo, referencia, script, descripcion, nb, useModelPrices, this);
-            // The rank parameter is ignored and the collection's Rank is used instead.
-            m.Write(Rank, line);
+            m.Write(rank, line);
             this.Add(m);
         }
 

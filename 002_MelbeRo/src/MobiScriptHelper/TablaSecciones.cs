@@ -280,8 +280,6 @@ namespace MelbeRo.MobiScriptHelper
         }
         /// <summary>
         /// Returns the first section with a block holding an article with this reference, or null.
-        /// The break leaves only the block loop, so the search goes on through later sections and a
-        /// later match replaces the earlier one.
         /// </summary>
         public Seccion RecuperaSeccionPorReferencia(string referencia)
         {
@@ -297,8 +295,8 @@ namespace MelbeRo.MobiScriptHelper
                         secc = seccion;
                         break;
                     }
-                    if (secc != null) break;
                 }
+                if (secc != null) break;
             }
             return secc;
         }

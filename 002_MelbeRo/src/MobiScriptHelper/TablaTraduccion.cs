@@ -11,7 +11,7 @@ namespace MelbeRo.MobiScriptHelper
     {
         private KD.SDK.Catalog _Catalog;
         private string _Fichero;
-        private List<string> _Idiomas;
+        private List<string> _Idiomas = new List<string>();
         private string _IdiomaTraduccion;
 
         public List<string> Idiomas
@@ -29,8 +29,7 @@ namespace MelbeRo.MobiScriptHelper
         {
             this._Catalog = catalog;
             this._Fichero = fichero;
-            // The language list exists only when a file name is given; otherwise
-            // ComprobarIdiomaTraduccion would dereference null.
+            // Without a file name the language list stays empty.
             if (!String.IsNullOrEmpty(this._Fichero))
             {
                 this._Idiomas = new List<string>();

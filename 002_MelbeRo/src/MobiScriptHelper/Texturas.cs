@@ -33,12 +33,11 @@ namespace MelbeRo.MobiScriptHelper
             _FicheroCatalogo = ficheroCatalogo;
             _ClaveCatalogo = claveCatalogo;
 
-            // An empty file name falls back to the catalog's temporary directory, but FileLoad
-            // below still receives the original argument.
+            // An empty file name falls back to the catalog's temporary directory.
             if(string.IsNullOrEmpty(_FicheroCatalogo))
                 _FicheroCatalogo = _Catalog.GetInfo(InfoId.info_temporary_directory);
 
-            _Appli.Catalog.FileLoad(ficheroCatalogo, claveCatalogo);
+            _Appli.Catalog.FileLoad(_FicheroCatalogo, claveCatalogo);
             // Non-short-circuit &: the line count is read from the catalog even when cargar is
             // false.
             if (Texturas > 0 & cargar)

@@ -417,7 +417,7 @@ namespace MelbeRo.Utils
                         }
                     }
                 }
-                else if ( i < varNumPalabras - 2 && palabrasScript[ i ].Contains( "(" ) && !palabrasScript[ i ].Contains( ")" ) && palabrasScript[ i + 1 ].Contains( ")" ) && !palabrasScript[ i + 1 ].Contains( "(" ) )
+                else if ( i < varNumPalabras - 1 && palabrasScript[ i ].Contains( "(" ) && !palabrasScript[ i ].Contains( ")" ) && palabrasScript[ i + 1 ].Contains( ")" ) && !palabrasScript[ i + 1 ].Contains( "(" ) )
                 {
                     palabrasScript[ i ] = palabrasScript[ i ] + " " + palabrasScript[ i + 1 ];
                     palabrasScript[ i + 1 ] = "";
@@ -467,7 +467,7 @@ namespace MelbeRo.Utils
 
                         if ( !varElemento.Contains( VAR ) && string.IsNullOrEmpty( _Principal ) )
                         {
-                            _Principal = varPalabra;
+                            _Principal = varElemento;
                             // varElementoScript is null when varElemento is empty, and this line
                             // would then throw.
                             _BlockPrincipal = varElementoScript.BlockCode;
@@ -648,10 +648,9 @@ namespace MelbeRo.Utils
 
         public string ColocaValorVariable( string textoValor, string valorSustitucion )
         {
-            // The value runs up to the first comma, space or close-paren. "\"=5,T" with "9" gives
-            // "\"=9,T". With no terminator, posicionEnValor stays 0 and the old text is kept after
-            // the new value.
-            int posicionEnValor = 0;
+            // The value runs up to the first comma, space or close-paren, or to the end. "\"=5,T"
+            // with "9" gives "\"=9,T".
+            int posicionEnValor = textoValor.Length;
             for ( int i = 0; i < textoValor.Length; i++ )
             {
                 if ( textoValor[ i ] == ',' || textoValor[ i ] == ' ' || textoValor[ i ] == ')' )
@@ -703,12 +702,12 @@ namespace MelbeRo.Utils
         }
 
         /// <summary>
-        /// Skips the leading "\"=": "\"=12,T" gives "12". With no terminator the length comes out
-        /// as -2 and Substring throws.
+        /// Skips the leading "\"=": "\"=12,T" gives "12", and with no terminator the value runs to
+        /// the end.
         /// </summary>
         public string RecuperaValor( string textoValor )
         {
-            int posicionEnValor = 0;
+            int posicionEnValor = textoValor.Length;
             for ( int i = 0; i < textoValor.Length; i++ )
             {
                 if ( textoValor[ i ] == ',' || textoValor[ i ] == ' ' || textoValor[ i ] == ')' )
