@@ -22,7 +22,7 @@ namespace QuaneRix.Tests
 
             Assert.Equal(2, ini.Count);
             Assert.Equal("1", ini["[Main]"]["A"]);
-            Assert.Equal("x", ini["Main"]["B"]);
+            Assert.Equal("x=y", ini["Main"]["B"]);
             Assert.Equal("2", ini["Otra"]["A"]);
             Assert.Equal("", ini["Main"]["Falta"]);
             Assert.Null(ini["Nada"]);
@@ -47,16 +47,29 @@ namespace QuaneRix.Tests
             Assert.False(config.SetConfigValue("Falta", "X", "1"));
             Assert.Equal("", config.GetConfigValue("Falta", "X"));
             Assert.False(config.UltimoValorRecuperadoOK);
+
+            // The plug-in's own file, in the working folder.
+            File.WriteAllText("PluginConfig.ini", "[Config]\nIdioma=es\n");
+            try
+            {
+                Assert.True(new IniConfig().SetConfigValueWithEqReWrite("Config", "Idioma", "en"));
+                Assert.Equal("en", new IniConfig("PluginConfig.ini").GetConfigValue("Idioma"));
+            }
+            finally
+            {
+                File.Delete("PluginConfig.ini");
+            }
         }
 
         [Fact]
         public void IniConfigRecurreALasLineasDeSuSeccion()
         {
             // "Clave = valor" is stored by IniData under "Clave ", so only the raw lines find it.
-            string ruta = Fichero("[Otra]\nRuta = otra\n[Config]\nRuta = c:\\datos\nFalta = c\n");
+            string ruta = Fichero("[Otra]\nRuta = otra\n[Config]\nRuta = c:\\datos\nFalta = c\nClave = a=b\n");
             var config = new IniConfig(ruta);
 
             Assert.Equal(" c:\\datos", config.GetConfigValue("Ruta"));
+            Assert.Equal(" a=b", config.GetConfigValue("Clave"));
             Assert.Equal(" otra", config.GetConfigValue("Otra", "Ruta"));
             // The scan ends at the next section's header.
             Assert.Equal("", config.GetConfigValue("Otra", "Falta"));
@@ -100,6 +113,11 @@ namespace QuaneRix.Tests
             File.WriteAllText(ruta, "ñ", new System.Text.UTF8Encoding(true));
             Assert.Equal(System.Text.Encoding.UTF8.WebName, ruta.GetEncoding().WebName);
             Assert.Equal(System.Text.Encoding.Default, "/no/existe".GetEncoding());
+            // A UTF-16 file that starts with "[", and a single-byte one that ends in "é".
+            File.WriteAllText(ruta, "[Config]", new System.Text.UnicodeEncoding(false, true));
+            Assert.Equal(System.Text.Encoding.Unicode, ruta.GetTypeEncoding());
+            File.WriteAllBytes(ruta, new byte[] { 0x63, 0x61, 0x66, 0xE9 });
+            Assert.Equal(System.Text.Encoding.Default, ruta.GetTypeEncoding());
         }
     }
 }

@@ -51,6 +51,28 @@ namespace QuaneRix.Tests
         }
 
         [Fact]
+        public void SubItemDeOtroModeloYMedidasConDecimalesEnOtraCultura()
+        {
+            // The recess has the parent's finish but another model; the cabinet is 600.5 wide.
+            string ruta = CopiaDatos("scene.xml");
+            File.WriteAllText(ruta, File.ReadAllText(ruta).Replace("<Dx>600</Dx>", "<Dx>600.5</Dx>")
+                .Replace("<Code>F02</Code><Name>Roble</Name>", "<Code>F01</Code><Name>Blanco</Name>")
+                .Replace("              <Model Code=\"ALB\" PriceColumn=\"2\" Name=\"Alba\"/>", "              <Model Code=\"NOR\" PriceColumn=\"2\" Name=\"Nórdico\"/>"));
+            var cultura = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("es-ES");
+            try
+            {
+                var escena = new Scene(0, ruta);
+                Assert.Equal(600.5, escena.Articulos.First().Ancho);
+                Assert.True(escena.Articulos.First().SubItems.Single().ModeloDistintoDelPadre);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = cultura;
+            }
+        }
+
+        [Fact]
         public void SubItemHeredaProveedorDelPadre()
         {
             var escena = new Scene(0, CopiaDatos("scene.xml"));
@@ -109,6 +131,22 @@ namespace QuaneRix.Tests
             // One entry for every catalogue of the supplier that the scene uses.
             Assert.Equal(2, escena.RecuperarProveedoresEnEscenaPorPvSup(proveedores).Count);
             Assert.Same(proveedores[0], escena.RecuperarProveedorGeneral(proveedores, escena.Headings[1]));
+        }
+
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
+        private static System.Tuple<System.Collections.Generic.List<Supplier>, System.Collections.Generic.List<Site>> ListasDeAyudantesSueltos()
+        {
+            return System.Tuple.Create(new SupplierXmlHelper(CopiaDatos("suppliers.xml")).Proveedores, new SiteXmlHelper(CopiaDatos("setup.xml")).Almacenes);
+        }
+
+        [Fact]
+        public void LasListasSiguenTrasSoltarSuAyudante()
+        {
+            var listas = ListasDeAyudantesSueltos();
+            System.GC.Collect();
+            System.GC.WaitForPendingFinalizers();
+            Assert.Equal(2, listas.Item1.Count);
+            Assert.NotEmpty(listas.Item2);
         }
 
         [Fact]

@@ -30,11 +30,11 @@ namespace QuaneRix.Application
          }
 
         /// <summary>
-        /// Only the path-taking constructor records _RutaConfig, which the write and raw-read paths
-        /// use.
+        /// Both constructors record _RutaConfig, which the write and raw-read paths use.
         /// </summary>
         public IniConfig()
         {
+            _RutaConfig = "PluginConfig.ini";
             _Ctor("PluginConfig.ini");
         }
         public IniConfig(string rutaConfig)
@@ -66,7 +66,7 @@ namespace QuaneRix.Application
         }
         /// <summary>
         /// When IniData gives an empty value, the raw lines are scanned instead. A line is split at
-        /// every "=", and the untrimmed second piece is taken, so "Ruta=a=b" gives "a".
+        /// the first "=", and the untrimmed rest is taken, so "Ruta=a=b" gives "a=b".
         /// </summary>
         public string GetConfigValue(string section, string valueConfig)
         {
@@ -92,7 +92,7 @@ namespace QuaneRix.Application
 
                         if (reset)
                         {
-                            string[] arr = line.Split(new[] {"="}, StringSplitOptions.None);
+                            string[] arr = line.Split(new[] {"="}, 2, StringSplitOptions.None);
                             if (arr.Count() > 1)
                             {
                                 if (arr[0].Trim() == valueConfig)
@@ -233,9 +233,9 @@ namespace QuaneRix.Application
                             string key = "";
                             string value = "";
 
-                            // A line without "=" gives an empty key and value. Only the second
-                            // piece is kept, trimmed, so "a=b=c" gives value "b".
-                            string[] arr = home.Split(new[] {"="}, StringSplitOptions.None);
+                            // A line without "=" gives an empty key and value. What follows the
+                            // first "=" is kept, trimmed, so "a=b=c" gives value "b=c".
+                            string[] arr = home.Split(new[] {"="}, 2, StringSplitOptions.None);
                             if (arr.Count() > 1)
                             {
                                 key = arr[0].Trim();

@@ -72,11 +72,12 @@ namespace QuaneRix.DatabaseConnector
         }
 
         /// <summary>
-        /// No connection is created here. The provider value is dropped because the setter only
-        /// applies to an existing connection.
+        /// The connection of the provider is created with no connection string, which
+        /// DBConnection.Connect(connectionString) gives it.
         /// </summary>
         public Database(int provider)
         {
+            _DatabaseConnection = DatabaseConnection.CreateConnection(provider, "");
             Provider = provider;
         }
 

@@ -173,11 +173,11 @@ namespace QuaneRix.Utilities
         {
             reVal = Encoding.UTF8;
         }
-        else if (ss[0] == 0xFE && ss[1] == 0xFF && ss[2] == 0x00)
+        else if (ss[0] == 0xFE && ss[1] == 0xFF)
         {
             reVal = Encoding.BigEndianUnicode;
         }
-        else if (ss[0] == 0xFF && ss[1] == 0xFE && ss[2] == 0x41)
+        else if (ss[0] == 0xFF && ss[1] == 0xFE)
         {
             reVal = Encoding.Unicode;
         }
@@ -222,10 +222,10 @@ namespace QuaneRix.Utilities
                 charByteCounter--;
             }
         }
-        // Throws if the data ends in the middle of a multi-byte sequence.
+        // Data that ends in the middle of a multi-byte sequence is not UTF-8.
         if (charByteCounter > 1)
         {
-            throw new Exception("Error byte format");
+            return false;
         }
         return true;
     }

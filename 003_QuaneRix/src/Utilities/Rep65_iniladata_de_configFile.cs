@@ -325,12 +325,12 @@ namespace QuaneRix.Utilities
 
         #region Helper
         /// <summary>
-        /// The text is split at every "=" and is not trimmed. "a = b=c" gives the key "a " and the
-        /// value " b". Without an "=", Key and Value keep their earlier contents.
+        /// The text is split at the first "=" and is not trimmed. "a = b=c" gives the key "a " and
+        /// the value " b=c". Without an "=", Key and Value keep their earlier contents.
         /// </summary>
         private void SplitKeyValueProp()
         {
-            string[] keyValuePair = _KeyValueProp.Split('=');
+            string[] keyValuePair = _KeyValueProp.Split(new[] { '=' }, 2);
             if (keyValuePair.Count() > 1)
             {
                 _Key = keyValuePair[0];

@@ -88,17 +88,12 @@ namespace QuaneRix.Utilities
         #endregion
 
         #region Destructor
+        /// <summary>
+        /// The lists are only let go: a caller may still hold them.
+        /// </summary>
         ~SceneXmlHelper()
         {
             _Cliente = null;
-            if (_Headings != null && _Headings.Count > 0)
-            {
-                _Headings.Clear();
-            }
-            if (_Articulos != null && _Articulos.Count > 0)
-            {
-                _Articulos.Clear();
-            }
             _Headings = null;
             _Articulos = null;
         }
@@ -384,6 +379,7 @@ namespace QuaneRix.Utilities
             // Both lists are replaced, not reused, so reloading never keeps items from a previous
             // load.
             _Headings = null;
+            _Heading = null;
             _Articulos = new List<Item>();
             _Headings = new List<Heading>();
             List<XElement> headings = ObtenerNodosPorNombreEnElement(
@@ -440,6 +436,7 @@ namespace QuaneRix.Utilities
                         heading.Acabados.Add(CargarAcabado(acabado));
                     }
                 }
+                _Headings.Add(heading);
                 List<XElement> articulos =
                     ObtenerNodosPorNombreEnElement("Item",
                     ObtenerNodoPorNombreEnElement("Items", element));
@@ -450,7 +447,6 @@ namespace QuaneRix.Utilities
                     heading.Articulos.Add(CargarArticulo(
                         articulo, heading.TopicCode, null,heading));
                 }
-                _Headings.Add(heading);
             }
         }
 
@@ -576,20 +572,20 @@ namespace QuaneRix.Utilities
             {
                 articulo.Puntos = puntos;
             }
-            // Dimensions are parsed without cultureNumberFormat, so they depend on the current
-            // culture's decimal separator.
+            // Dimensions go through cultureNumberFormat too, as the export writes "." as the
+            // decimal point whatever the culture.
             double med = 0;
-            string strMed = ValorDeNodoPorNombreEnElement("Dx", element);
+            string strMed = ValorDeNodoPorNombreEnElement("Dx", element).cultureNumberFormat();
             if (Double.TryParse(strMed, out med))
             {
                 articulo.Ancho = med;
             }
-            strMed = ValorDeNodoPorNombreEnElement("Dy", element);
+            strMed = ValorDeNodoPorNombreEnElement("Dy", element).cultureNumberFormat();
             if (Double.TryParse(strMed, out med))
             {
                 articulo.Fondo = med;
             }
-            strMed = ValorDeNodoPorNombreEnElement("Dz", element);
+            strMed = ValorDeNodoPorNombreEnElement("Dz", element).cultureNumberFormat();
             if (Double.TryParse(strMed, out med))
             {
                 articulo.Alto = med;
@@ -597,17 +593,17 @@ namespace QuaneRix.Utilities
             // The order (catalog) dimensions are kept apart from the placed dimensions above and
             // follow the same parsing rule.
             double med2 = 0;
-            string strMed2 = ValorDeNodoPorNombreEnElement("DxOrder", element);
+            string strMed2 = ValorDeNodoPorNombreEnElement("DxOrder", element).cultureNumberFormat();
             if (Double.TryParse(strMed2, out med2))
             {
                 articulo.AnchoEnCatalogo = med2;
             }
-            strMed2 = ValorDeNodoPorNombreEnElement("DyOrder", element);
+            strMed2 = ValorDeNodoPorNombreEnElement("DyOrder", element).cultureNumberFormat();
             if (Double.TryParse(strMed2, out med2))
             {
                 articulo.FondoEnCatalogo = med2;
             }
-            strMed2 = ValorDeNodoPorNombreEnElement("DzOrder", element);
+            strMed2 = ValorDeNodoPorNombreEnElement("DzOrder", element).cultureNumberFormat();
             if (Double.TryParse(strMed2, out med2))
             {
                 articulo.AltoEnCatalogo = med2;
@@ -661,16 +657,15 @@ namespace QuaneRix.Utilities
             articulo.Modelo.Descripcion = ValorDeNodoPorNombreEnElement(
                 "Description", ObtenerNodosPorNombreEnElement(
                 "Model", element).FirstOrDefault());
-            // This check reads the field, not the Heading property, so it runs only once the
-            // Heading property has cached a first heading.
+            // The first heading is in the list while its own items load.
             if (padre != null)
             {
-                if(_Heading != null)
+                if(Heading != null)
                 {
                     // A subitem counts as a different model when its model code differs from
                     // either its parent or the first heading.
                     if (padre.Modelo.Codigo != articulo.Modelo.Codigo ||
-                        articulo.Modelo.Codigo != _Heading.Modelo.Codigo)
+                        articulo.Modelo.Codigo != Heading.Modelo.Codigo)
                         articulo.ModeloDistintoDelPadre = true;
                 }
             }

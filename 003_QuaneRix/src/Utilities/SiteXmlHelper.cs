@@ -20,12 +20,11 @@ namespace QuaneRix.Utilities
             Ruta = ruta;
         }
 
+        /// <summary>
+        /// The lists are only let go: a caller may still hold them.
+        /// </summary>
         ~SiteXmlHelper()
         {
-            if (_Almacenes != null)
-                _Almacenes.Clear();
-            if (_Vendedores != null)
-                _Vendedores.Clear();
             _Almacenes = null;
             _Vendedores = null;
         }

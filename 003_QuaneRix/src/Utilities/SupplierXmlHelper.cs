@@ -20,11 +20,11 @@ namespace QuaneRix.Utilities
             Ruta = ruta;
         }
 
+        /// <summary>
+        /// The list is only let go: a caller may still hold it.
+        /// </summary>
         ~SupplierXmlHelper()
         {
-            if (_Proveedores != null)
-                _Proveedores.Clear();
-
             _Proveedores = null;
         }
         #endregion
