@@ -19,9 +19,8 @@ Public Class CrystalReportHelper
     Sub New(ByVal dataName As String, ByVal rptPath As String, ByVal exportPath As String, ByVal xsdPath As String, ByVal listaXsd As Dictionary(Of String, String), ByVal listaDatos As IEnumerable(Of QuaneRixCR.CrystalReportsAsistant.IObjectable))
         _RptPath = rptPath
         _ExportPath = exportPath
-        ' listaDatos must be a List(Of IObjectable) or Nothing. Any other IEnumerable makes CType
-        ' throw InvalidCastException.
-        _ListaData = CType(listaDatos, List(Of QuaneRixCR.CrystalReportsAsistant.IObjectable))
+        ' Any IEnumerable is taken, as a list of its own; Nothing stays Nothing.
+        _ListaData = If(listaDatos Is Nothing, Nothing, listaDatos.ToList())
         _DataName = dataName
         _XsdPath = xsdPath
 
@@ -46,7 +45,8 @@ Public Class CrystalReportHelper
     End Sub
 
     Public Sub LoadReportFromDataTable()
-        Dim Rpt As New ReportDocument()
+        ' The document is released once exported, or when it fails.
+        Using Rpt As New ReportDocument()
         Try
             Rpt.Load(_RptPath)
 
@@ -69,13 +69,14 @@ Public Class CrystalReportHelper
 
             Throw
         End Try
+        End Using
     End Sub
 
     ''' <summary>
     ''' Like LoadReportFromDataTable, and each sub-report gets its table (and schema) the same way.
     ''' </summary>
     Public Sub LoadReportFromDataTableWithSubReports(ByVal exportar As Boolean)
-        Dim Rpt As New ReportDocument()
+        Using Rpt As New ReportDocument()
         Rpt.Load(_RptPath)
         _Dt = XsdGenerate()
         FillDataTable(_Dt)
@@ -97,6 +98,7 @@ Public Class CrystalReportHelper
         Next
 
         If exportar Then Rpt.ExportToDisk(ExportFormatType.PortableDocFormat, _ExportPath)
+        End Using
     End Sub
 
     Private Function ParametrosInforme() As ParameterFields

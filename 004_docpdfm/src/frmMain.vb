@@ -277,8 +277,8 @@ Public Class frmMain
                 ' and always looked up relative to it.
                 iniFile.Write("FileLogo", imagenLogo, "DocPdfInternal")
 
-                'si existia un fichero con el mismo nombre lo borramos para sobreescibirlo
-                If existeArchivo Then
+                'si existia un fichero con el mismo nombre lo borramos para sobreescibirlo, salvo que sea el elegido
+                If existeArchivo And fileOpen.FileName <> GlobalesVariables.ExecutablePath + imagenLogo Then
                     'Fichero destino
                     File.Delete(GlobalesVariables.ExecutablePath + imagenLogo)
 

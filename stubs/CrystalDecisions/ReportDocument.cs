@@ -13,7 +13,7 @@ using PdfSharpCore.Pdf;
 
 namespace CrystalDecisions.CrystalReports.Engine
 {
-    public class ReportDocument
+    public class ReportDocument : IDisposable
     {
         private readonly List<DataTable> _Tablas = new List<DataTable>();
         private readonly List<KeyValuePair<string, object>> _Parametros = new List<KeyValuePair<string, object>>();
@@ -25,6 +25,15 @@ namespace CrystalDecisions.CrystalReports.Engine
         public void Load(string fileName)
         {
             FileName = fileName;
+        }
+
+        /// <summary>
+        /// Lets go of the tables and parameters; the stand-in holds nothing else.
+        /// </summary>
+        public void Dispose()
+        {
+            _Tablas.Clear();
+            _Parametros.Clear();
         }
 
         public void SetDataSource(object dataSource)

@@ -158,6 +158,12 @@ Public Class VentanaTests
             Assert.Equal(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo), GlobalesVariables.GImagenLogo)
             Assert.NotNull(Ctrl(Of PictureBox)(frm, "pbLogo").Image)
             Assert.True(File.Exists(GlobalesVariables.ExecutablePath + "logopdf.jpg"))
+
+            ' The logo chosen again from the program's folder stays there.
+            dialogos.Fichero = GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo)
+            Ctrl(Of Button)(frm, "btnCambiarLogo").PerformClick()
+            Assert.Equal({"Se va a sobreescribir el fichero de logo. ¿Désea continuar?"}, dialogos.Mensajes)
+            Assert.True(File.Exists(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo)))
         End Using
         File.Delete(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo))
     End Sub
