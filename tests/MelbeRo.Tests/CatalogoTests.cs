@@ -111,6 +111,7 @@ namespace MelbeRo.Tests
             Assert.Equal(new[] { "F01 Blanco", "F02 Roble" }, modelos.AcabadosModelo(alba.Rank).Select(a => a.Codigo + " " + a.Referencia));
             Assert.Single(modelos.TiposAcabadosModelo(alba.Rank));
             Assert.Single(alba.Entidades2D);
+            Assert.Equal(2, alba.AcabadosModelo.Count);
 
             var tipos = new TablaModelosTipoAcabado(_Appli, _Fichero, "");
             tipos.Carga(-1, 0);
@@ -153,6 +154,8 @@ namespace MelbeRo.Tests
             var tiposAcabado = new TablaFamiliaTiposAcabado(_Appli, _Fichero, "");
             tiposAcabado.CargaTiposAcabados(-1, 0);
             Assert.Equal(2, tiposAcabado.Count);
+            Assert.Equal(1, familia.Delete(-1, 0));
+            Assert.Equal(0, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.Familias));
         }
 
         [Fact]
@@ -188,6 +191,11 @@ namespace MelbeRo.Tests
             dico.Traducir(1);
             _Appli.Catalog.FileLoad(_Fichero, "");
             Assert.Equal("Base unit", _Appli.Catalog.DicoGetStringFromKey("Mueble bajo de una puerta", "EN"));
+            // A language the table lacks gets no texts.
+            new MelbeRo.MobiScriptHelper.Dico(_Appli, new TablaArticulos(_Appli, _Fichero, ""), "DE", _Fichero,
+                Path.Combine(Path.GetTempPath(), "dico.log"), Path.Combine("data", "traducciones.txt"), new List<string>()).Traducir(1);
+            _Appli.Catalog.FileLoad(_Fichero, "");
+            Assert.Equal("", _Appli.Catalog.DicoGetStringFromKey("Mueble bajo de una puerta", "DE"));
         }
 
         [Fact]
