@@ -5,7 +5,7 @@ Imports docpdfm
 
 ''' <summary>
 ''' Cierra los diálogos modales que abre el programa mientras dura una prueba: anota el texto de
-''' cada MessageBox y lo acepta, elige Fichero en los diálogos de fichero y pasa los demás
+''' cada MessageBox y lo acepta (o lo cancela, con CancelaMensajes), elige Fichero en los diálogos de fichero y pasa los demás
 ''' formularios a Responde (o pulsa su botón de aceptar).
 ''' </summary>
 Public Class Dialogos
@@ -14,6 +14,7 @@ Public Class Dialogos
     Public ReadOnly Mensajes As New List(Of String)
     Public ReadOnly Formularios As New List(Of String)
     Public Fichero As String
+    Public CancelaMensajes As Boolean
     Public Responde As Action(Of Form)
 
     Private ReadOnly _Atendidos As New HashSet(Of Form)
@@ -41,7 +42,7 @@ Public Class Dialogos
         Dim tipo As String = f.GetType().Name
         If tipo = "MessageBoxForm" Then
             Mensajes.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-            f.Controls.OfType(Of Button).First().PerformClick()
+            f.Controls.OfType(Of Button).First(Function(b) Not CancelaMensajes OrElse b.Text = "Cancel").PerformClick()
         ElseIf tipo = "DialogForm" Then
             Formularios.Add(tipo)
             For Each combo In f.Controls.OfType(Of ComboBox).Where(Function(c) c.GetType() Is GetType(ComboBox))

@@ -164,8 +164,21 @@ Public Class VentanaTests
             Ctrl(Of Button)(frm, "btnCambiarLogo").PerformClick()
             Assert.Equal({"Se va a sobreescribir el fichero de logo. ¿Désea continuar?"}, dialogos.Mensajes)
             Assert.True(File.Exists(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo)))
+
+            ' Another logo whose name is taken in the program's folder: cancelling keeps the saved one.
+            Dim otro As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+            Directory.CreateDirectory(otro)
+            otro = Path.Combine(otro, "otro.png")
+            File.Copy(nuevo, otro)
+            File.Copy(nuevo, GlobalesVariables.ExecutablePath + "otro.png", True)
+            dialogos.Fichero = otro
+            dialogos.CancelaMensajes = True
+            Ctrl(Of Button)(frm, "btnCambiarLogo").PerformClick()
+            Assert.Equal(Path.GetFileName(nuevo), New IniFile(ini).Read("FileLogo", "DocPdfInternal"))
+            Assert.True(File.Exists(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo)))
         End Using
         File.Delete(GlobalesVariables.ExecutablePath + Path.GetFileName(nuevo))
+        File.Delete(GlobalesVariables.ExecutablePath + "otro.png")
     End Sub
 
     <Fact>
