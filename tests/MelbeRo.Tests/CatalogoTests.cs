@@ -121,6 +121,12 @@ namespace MelbeRo.Tests
             modelos.AddWriteByReferencia("ALB", 1, "Alba", "", "Lacado mate", 1, "0");
             Assert.Equal(new[] { "ALB", "NOR" }, Enumerable.Range(0, 2).Select(l => _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.MODELO, -1, l, 0)));
             Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO));
+            modelos.AddWriteByReferencia("NOR", 1, "Nórdico", "", "Roble", 1, "0");
+            Assert.Equal("Roble", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.MODELO, -1, 1, 4));
+            Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO));
+            // A finish found at the first line is written there, not inserted again.
+            Assert.True(modelos.AcabadosModelo(alba.Rank)[0].WriteByReferencia(0, 0));
+            Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO_ACABADO, 0));
 
             // A model with two reference lines: the next model keeps its finishes.
             CambiaCatalogo(c => c.Replace("table\tMODELO_REFERENCIA\t0\t0\ncluster\nrow\tALB", "table\tMODELO_REFERENCIA\t0\t0\ncluster\nrow\tALB\nrow\tALB2"));
@@ -156,6 +162,16 @@ namespace MelbeRo.Tests
             Assert.Equal(2, tiposAcabado.Count);
             Assert.Equal(1, familia.Delete(-1, 0));
             Assert.Equal(0, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.Familias));
+
+            // Each finish type loads its own finishes when the first one has two.
+            CambiaCatalogo(c => c.Replace("Frente liso\t1\t1\t0\tF\t1", "Frente liso\t1\t1\t0\tF\t2")
+                .Replace("\ncluster\nrow\tFAM1\tT01", "\nrow\tFAM1\tF02\tF02\tRoble\ncluster\nrow\tFAM1\tT01"));
+            familias = new TablaFamilias(_Appli, _Fichero, "");
+            familias.Carga();
+            tiposAcabado = new TablaFamiliaTiposAcabado(_Appli, _Fichero, "");
+            tiposAcabado.CargaTiposAcabados(-1, 0);
+            foreach (var tipos in new[] { familias.Single().TiposAcabado, tiposAcabado })
+                Assert.Equal(new[] { "F01 F02", "T01" }, tipos.Select(t => string.Join(" ", t.FamiliaAcabados.Select(a => a.Codigo))));
         }
 
         [Fact]
@@ -179,6 +195,20 @@ namespace MelbeRo.Tests
             // A new entity goes to a line of its own.
             entidades.AddWrite("ZOCALO", 100, 20, 150, 0, 0, 0, 0, 0, 0, 0, 0, 4, 0);
             Assert.StartsWith("ZOCALO\t100\t20\t150", _Appli.Catalog.TableGetLine(CatalogEnum.TableId.TableIdEntity3d, -1, 3));
+
+            // With one primitive an entity, a new entity's primitive goes to its own cluster,
+            // appended or inserted before another entity.
+            CambiaCatalogo(c => c.Replace("row\tCYL\t20\t20\t100\n", ""));
+            entidades = new TablaEntidades3D(_Appli, _Fichero, "");
+            entidades.Carga(true);
+            var esfera = new TablaPrimitivas3D(_Appli.Catalog);
+            esfera.Add("SPH", "", "", "", 0, 0, 0, "", "", "", 0, 0, "", "", "");
+            entidades.AddWrite("ZOC", 100, 20, 150, 0, 0, 0, 0, 0, 0, 0, 0, 2, 0, esfera);
+            entidades.AddWrite("TAPA", 600, 20, 20, 0, 0, 0, 0, 0, 0, 0, 0, 1, 0, esfera);
+            entidades = new TablaEntidades3D(_Appli, _Fichero, "");
+            entidades.Carga(true);
+            Assert.Equal(new[] { "CAJON BOX", "TAPA SPH", "PUERTA BOX", "ZOC SPH" },
+                entidades.Select(e => e.Referencia + " " + string.Join(" ", e.Primitivas3D.Select(p => p.Codigo))));
         }
 
         [Fact]
@@ -221,7 +251,10 @@ namespace MelbeRo.Tests
 
             // A block split in its last two words, and one in three.
             Assert.Equal(new[] { "ALT", "&ZOC(A=1, B=2)" }, new ScriptParser("ALT &ZOC(A=1, B=2)").ScriptElems.Select(e => e.Elem));
-            Assert.Equal("BAJ(W=600,P=580,H=720)", new ScriptParser("BAJ(W=600, P=580, H=720)").Principal);
+            var tres = new ScriptParser("BAJ(W=600, P=580, H=720) &ZOC");
+            Assert.Equal("BAJ(W=600,P=580,H=720) &ZOC", tres.ModifiedScript);
+            Assert.Equal("580", tres.RecuperaValorParametroDePrincipal("P"));
+            Assert.Equal("CAJ(W=600, P=580, H=720) BAJ(W=600, P=580, H=720) &ZOC", tres.ScriptConCajaEstiramiento("CAJ"));
         }
 
         [Fact]

@@ -196,7 +196,8 @@ namespace MelbeRo.MobiScriptHelper
         /// <summary>
         /// Primitives are written even when a column write failed. Their result is ignored and only
         /// the column result is returned. Primitive n goes to line n of the primitives' cluster of
-        /// the entity's line, as Carga reads them: the third primitive to line 2.
+        /// the entity's line, as Carga reads them: the third primitive to line 2, added to the
+        /// cluster when it is not there yet.
         /// </summary>
         public bool Write(int rank, int line)
         {
@@ -210,6 +211,8 @@ namespace MelbeRo.MobiScriptHelper
                 int x = 0;
                 foreach(Primitiva3D primitiva in _Primitivas3D)
                 {
+                    if (x >= CurrentCatalog.TableGetLinesNb(primitiva.IdTabla, line))
+                        primitiva.InsertLine(line, x);
                     primitiva.Write(line, x++);
                 }
             }

@@ -206,8 +206,8 @@ namespace MelbeRo.MobiScriptHelper
 
                 FamiliaTipoAcabado o = new FamiliaTipoAcabado(this._TiposAcabado);
                 o.Read(rank, line + i);
-                // Each block loads its finishes using this family's Nb as the count.
-                o.CargaAcabados(rank, line, this.Nb);
+                // Each block loads its own finishes: the cluster at the block's line of the table.
+                o.CargaAcabados((rank < 0 ? 0 : CurrentCatalog.TableGetFirstLineRankFromClusterRank(o.IdTabla, rank)) + line + i, 0, o.Nb);
 
                 // Anadir opcion a la lista
                 _TiposAcabado.Add(o);
@@ -336,7 +336,7 @@ namespace MelbeRo.MobiScriptHelper
                 theFamiliasRank = InsertLine(rank, line);
             }
 
-            return this.Write(theFamiliasRank, line); ;
+            return this.Write(rank, theFamiliasRank); ;
         }
 
         public bool WriteByCodigo(int rank, int line)

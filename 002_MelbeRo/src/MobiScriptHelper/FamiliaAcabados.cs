@@ -324,12 +324,12 @@ namespace MelbeRo.MobiScriptHelper
         public bool WriteByReferencia(int rank, int line)
         {
             int theFamiliasRank = LineRank(this.Referencia, rank, line);
-            if (theFamiliasRank <= 0 && ReadColumnString(theFamiliasRank, line, 0) != this.Referencia)
+            if (theFamiliasRank <= 0 && ReadReferencia(theFamiliasRank, line) != this.Referencia)
             {
                 theFamiliasRank = InsertLine(rank, line);
             }
 
-            return this.Write(theFamiliasRank, line); ;
+            return this.Write(rank, theFamiliasRank); ;
         }
 
         /// <summary>
@@ -660,17 +660,16 @@ namespace MelbeRo.MobiScriptHelper
                 // Anadir bloque a la lista 
                 this.Add(o);
 
-                // With a positive rank, the finish rows start at the first line of that rank's
-                // cluster in FamiliasAcabados. Otherwise the cluster rank is derived from the line
-                // number.
+                // The finish rows are the cluster of FamiliasAcabados at the block's own line,
+                // counted from the first line of the rank's cluster when the rank is positive.
                 int rankFamiliaAcabados = 0;
                 if (rank > 0)
                 {
-                    rankFamiliaAcabados = this.CurrentCatalog.TableGetFirstLineRankFromClusterRank(CatalogEnum.TableId.FamiliasAcabados, rank);
+                    rankFamiliaAcabados = this.CurrentCatalog.TableGetFirstLineRankFromClusterRank(CatalogEnum.TableId.FAMILIA_TIPO_ACABADO, rank) + line + i;
                 }
                 else
                 {
-                    rankFamiliaAcabados = this.CurrentCatalog.TableGetClusterRankFromLineRank(CatalogEnum.TableId.FamiliasAcabados, line + i);
+                    rankFamiliaAcabados = line + i;
                 }
 
                 // Loads o.Nb finishes starting at line 0 of the cluster that was found.

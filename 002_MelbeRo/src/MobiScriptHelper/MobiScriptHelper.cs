@@ -237,18 +237,18 @@ namespace MelbeRo.MobiScriptHelper
 
         /// <summary>
         /// Finds the row whose reference matches Referencia. A new line is inserted only when the
-        /// lookup returns a rank of zero or less and column 0 of that rank does not hold
+        /// lookup returns a line of zero or less and the reference column there does not hold
         /// Referencia. The fields are then written into the row that was found or inserted.
         /// </summary>
         public bool WriteByReferencia(int rank = -1, int line = -1)
         {
             int rank2 = LineRank(Referencia, rank, line, true, false);
             if (rank2 <= 0 && 
-                ReadColumnString(rank2, line, 0) != Referencia)
+                ReadReferencia(rank2, line) != Referencia)
             {
                 rank2 = InsertLine(rank, line);
             }
-            return Write(rank2, line);
+            return Write(rank, rank2);
         }        
         
         /// <summary>
@@ -691,11 +691,11 @@ namespace MelbeRo.MobiScriptHelper
         {
             int rank2 = LineRank(Referencia, rank, line, true, false);
             if (rank2 <= 0 &&
-                ReadColumnString(rank2, line, 0) != Referencia)
+                ReadReferencia(rank2, line) != Referencia)
             {
                 rank2 = InsertLine(rank, line);
             }
-            return Write(rank2, line);
+            return Write(rank, rank2);
         }
 
         public bool Write(int rankN = -1, int lineN = -1)
@@ -983,11 +983,11 @@ namespace MelbeRo.MobiScriptHelper
         {
             int rank2 = LineRank(_Referencia, rank, line, true, false);
             if (rank2 <= 0 &&
-                ReadColumnString(rank2, line, 0) != Referencia)
+                ReadReferencia(rank2, line) != Referencia)
             {
                 rank2 = InsertLine(rank, line);
             }
-            return Write(rank2, line);
+            return Write(rank, rank2);
         }
         public bool Write(int rank, int line)
         {

@@ -152,8 +152,8 @@ namespace MelbeRo.MobiScriptHelper
             {
                 referenceLine = InsertLine(rank, line);
             }
-            // The found or inserted rank is used as the rank and the original line as the line.
-            return Write(referenceLine, line);
+            // The row is written at the line found or inserted, in the rank given.
+            return Write(rank, referenceLine);
         }
         public bool WriteByCodigo(int rank, int line)
         {

@@ -227,17 +227,17 @@ namespace MelbeRo.MobiScriptHelper
         public string ReadCoefFresnel(int rank, int line) => ReadColumnString(rank, line, 17);
 
         /// <summary>
-        /// Inserts a new line when the rank found is zero or less and column 0 there does not hold
-        /// the reference, then writes all columns at that rank.
+        /// Inserts a new line when the line found is zero or less and the reference column there
+        /// does not hold the reference, then writes all columns at that line.
         /// </summary>
         public bool WriteByReferencia(int rank,int line)
         {
             int lineRank = LineRank(Referencia, rank, line);
-            if (lineRank <= 0 && ReadColumnString(lineRank, line, 0) != Referencia)
+            if (lineRank <= 0 && ReadReferencia(lineRank, line) != Referencia)
             {
                 lineRank = InsertLine(rank, line);
             }
-            return Write(lineRank, line);
+            return Write(rank, lineRank);
         }
 
         public bool WriteByCodigo(int rank, int line)

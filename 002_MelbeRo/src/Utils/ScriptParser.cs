@@ -380,7 +380,6 @@ namespace MelbeRo.Utils
         /// </summary>
         private void InitBasicElmems()
         {
-            int iIndex = 0;
             int varNumPalabras = 0;
 
             string[] palabrasScript = _Script.ExtractWords( " " + System.Environment.NewLine );
@@ -446,14 +445,14 @@ namespace MelbeRo.Utils
                     else
                     {
                         string varElemento = "";
-                        for ( int j = iIndex; j < varNumPalabras; j++ )
+                        for ( int j = i; j < varNumPalabras; j++ )
                         {
-                            varElemento += palabrasScript[ j ];
+                            // The words keep the spaces between them, as in the script.
+                            varElemento += ( j > i ? " " : "" ) + palabrasScript[ j ];
                             if ( palabrasScript[ j ].Contains( ")" ) )
                             {
-                                // iIndex is set to the closing word minus one; the iIndex++ below
-                                // then leaves it on that word.
-                                iIndex = j - 1;
+                                // The loop goes on after the closing word.
+                                i = j;
                                 break;
                             }
                         }
@@ -474,7 +473,6 @@ namespace MelbeRo.Utils
                             varElementoScript.Principal = true;
                         }
                     }
-                    iIndex++;
                 }
             }
         }
@@ -771,8 +769,8 @@ namespace MelbeRo.Utils
 
         /// <summary>
         /// Text before the first "(" is the block code; text after it, split on comma and
-        /// close-paren, gives the parameters. Repeated names keep their first value. Without "("
-        /// the block code stays null.
+        /// close-paren and trimmed, gives the parameters. Repeated names keep their first value.
+        /// Without "(" the block code stays null.
         /// </summary>
         public ScriptElem( string value )
         {
@@ -788,7 +786,7 @@ namespace MelbeRo.Utils
 
                 // Only the piece up to the second "(" is read, so a nested "(" drops the text that
                 // follows it.
-                string[] split2     = splited[ 1 ].ExtractWords( ",)" );
+                string[] split2     = splited[ 1 ].ExtractWords( ",)" ).Select( x => x.Trim() ).ToArray();
 
                 foreach ( string varPalabra in split2 )
                 {
