@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Drawing;
 using System.Drawing.Printing;
 using System.Windows.Forms;
@@ -294,6 +295,9 @@ namespace BriroNia.Forms
             // el Panel adecuado. The measures of the control being replaced go to the new one.
             int li = LI, ld = LD, d = D;
             double ag = AG;
+            // The controls dropped here are disposed, and the images they loaded with them.
+            foreach (Control anterior in pCargadorControlMedidasImagen.Controls.Cast<Control>().ToList())
+                anterior.Dispose();
             pCargadorControlMedidasImagen.Controls.Clear();
             // At most one of the three controls is non-null once this method ends. The LI, LD, D
             // and AG properties rely on that.

@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 using BriroNia.Classes;
@@ -145,6 +146,9 @@ namespace BriroNia.Forms
         private void CargaControlTipoDeCasco()
         {
             // utilizo sólo un control para mostrar la imagen
+            // The controls dropped here are disposed, and the images they loaded with them.
+            foreach (Control anterior in this.pCargadorControlMedidasImagen.Controls.Cast<Control>().ToList())
+                anterior.Dispose();
             this.pCargadorControlMedidasImagen.Controls.Clear();
             // All six are cleared so that RecuperarValoresMedidasEncastre, which reads the first
             // non-null control, only ever sees the one on screen.

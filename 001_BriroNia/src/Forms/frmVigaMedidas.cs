@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Printing;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using BriroNia.Classes;
 using BriroNia.Utils;
@@ -218,6 +219,9 @@ namespace BriroNia.Forms
         {
             // The three fields are reset here, so the getters read the control of the position
             // chosen.
+            // The controls dropped here are disposed, and the images they loaded with them.
+            foreach (Control anterior in pCargadorControlMedidasImagen.Controls.Cast<Control>().ToList())
+                anterior.Dispose();
             pCargadorControlMedidasImagen.Controls.Clear();
             _CntrlVigaSuperior = null;
             _CntrlVigaCentral = null;

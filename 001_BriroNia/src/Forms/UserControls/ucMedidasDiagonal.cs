@@ -169,6 +169,10 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Config.PathImagesResources + "diagonal.png"))
             {
                 pbImagen.Image = Image.FromFile(Config.PathImagesResources + "diagonal.png");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

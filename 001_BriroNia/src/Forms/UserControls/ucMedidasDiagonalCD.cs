@@ -140,7 +140,13 @@ namespace BriroNia.Forms.UserControls
         private void CargarImagenes()
         {
             if (System.IO.File.Exists(Config.PathImagesResources + "diagonalCD.png"))
+            {
                 this.pbImagen.Image = Image.FromFile(Config.PathImagesResources + "diagonalCD.png");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
+            }
         }
 
         /// <summary>

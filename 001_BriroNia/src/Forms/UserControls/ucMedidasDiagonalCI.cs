@@ -154,6 +154,10 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Config.PathImagesResources + "diagonalCI.png"))
             {
                 pbImagen.Image = Image.FromFile(Config.PathImagesResources + "diagonalCI.png");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

@@ -82,8 +82,10 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Utils.Config.PathImagesResources + "plantaEncastreCentralLAbiertaNeutro.jpg"))
             {
                 pbImagen.Image = Image.FromFile(Utils.Config.PathImagesResources + "plantaEncastreCentralLAbiertaNeutro.jpg");
-                // The image holds its file until it is disposed, with the control.
-                Disposed += (s, e) => pbImagen.Image.Dispose();
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

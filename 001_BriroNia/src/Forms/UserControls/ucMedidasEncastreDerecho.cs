@@ -80,6 +80,10 @@ namespace BriroNia.Forms.UserControls
             if (File.Exists(Utils.Config.PathImagesResources + "plantaEncastreDerechoNeutro.jpg"))
             {
                 pbImagen.Image = Image.FromFile(Utils.Config.PathImagesResources + "plantaEncastreDerechoNeutro.jpg");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

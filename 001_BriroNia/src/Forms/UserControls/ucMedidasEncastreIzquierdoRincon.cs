@@ -89,6 +89,10 @@ namespace BriroNia.Forms.UserControls {
         private void CargarImagenes() {
             if (System.IO.File.Exists(Config.PathImagesResources + "plantaEncastreIzquierdoLAbiertaNeutro.jpg")) {
                 pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + "plantaEncastreIzquierdoLAbiertaNeutro.jpg");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

@@ -97,8 +97,10 @@ namespace BriroNia.Forms.UserControls
             {
                 this.pbImagen.Image.Dispose();
                 this.pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + @"vigaEnAnchura.png");
-                // The image holds its file until it is disposed, with the control.
-                Disposed += (s, e) => pbImagen.Image.Dispose();
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 

@@ -98,7 +98,12 @@ namespace BriroNia.Forms.UserControls
             {
                 // A file in the images folder replaces the picture built in by the designer.
                 // Without the file, the built-in picture stays.
+                this.pbImagen.Image.Dispose();
                 this.pbImagen.Image = System.Drawing.Image.FromFile(Config.PathImagesResources + @"vigaEnAnchura.png");
+                // The image holds its file until it is disposed, with the control, whose picture
+                // box has already let it go by then.
+                var imagen = pbImagen.Image;
+                Disposed += (s, e) => imagen.Dispose();
             }
         }
 
