@@ -124,6 +124,9 @@ namespace MelbeRo.Tests
             modelos.AddWriteByReferencia("NOR", 1, "Nórdico", "", "Roble", 1, "0");
             Assert.Equal("Roble", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.MODELO, -1, 1, 4));
             Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO));
+            // A 2D profile found past the line the search starts at is written at its own line.
+            Assert.True(new Entidad2D("ZOC2", 175, 20, 0, 0, 0, 0, 0, 0, 0, 0, 0, new TablaEntidades2D(_Appli, _Fichero, "")).WriteByReferencia(0, 0));
+            Assert.Equal("ZOC1", _Appli.Catalog.TableGetLineInfo(CatalogEnum.TableId.TableIdEntity2d, 0, 0, 0));
             // A finish found at the first line is written there, not inserted again.
             Assert.True(modelos.AcabadosModelo(alba.Rank)[0].WriteByReferencia(0, 0));
             Assert.Equal(2, _Appli.Catalog.TableGetLinesNb(CatalogEnum.TableId.MODELO_ACABADO, 0));

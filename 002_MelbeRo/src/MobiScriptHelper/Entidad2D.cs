@@ -96,7 +96,8 @@ namespace MelbeRo.MobiScriptHelper
         /// <summary>
         /// Stores the lookup result in the parent's Rank. When that is 0 or less and column 0 at
         /// the given position holds another reference, a new line is inserted and used as the write
-        /// target, so a different row is not overwritten.
+        /// target, so a different row is not overwritten; a reference found further on is written
+        /// at its own line.
         /// </summary>
         public bool WriteByReferencia(int rank, int line)
         {
@@ -110,7 +111,7 @@ namespace MelbeRo.MobiScriptHelper
                     this.Line = line;
                 }
             }
-            return Write(rank, line);
+            return Write(rank, _Parent.Rank > 0 ? _Parent.Rank : line);
         }
 
         /// <summary>
