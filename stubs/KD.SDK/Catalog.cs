@@ -359,7 +359,7 @@ namespace KD.SDK
                 clusters.Add(new List<List<string>>());
             var cluster = rank < 0 ? clusters.Last() : clusters[rank];
             int primera = rank < 0 ? TableGetLinesNb(id) : cluster.Count;
-            SiguenLasPrimitivas(id, rank < 0 ? primera : TableGetFirstLineRankFromClusterRank(id, rank) + primera, linesNb);
+            SiguenLasPrimitivas(id, rank, primera, linesNb);
             for (int i = 0; i < linesNb; i++)
                 cluster.Add(new List<string>());
             return primera;
@@ -374,7 +374,7 @@ namespace KD.SDK
             int posicion;
             if (!Situa(id, rank, line, out cluster, out posicion))
                 return -1;
-            SiguenLasPrimitivas(id, rank < 0 ? line : TableGetFirstLineRankFromClusterRank(id, rank) + line, linesNb);
+            SiguenLasPrimitivas(id, rank, line, linesNb);
             for (int i = 0; i < linesNb; i++)
                 cluster.Insert(posicion, new List<string>());
             return line;
@@ -390,7 +390,7 @@ namespace KD.SDK
             if (!Situa(id, rank, line, out cluster, out posicion))
                 return 0;
             int borradas = Math.Min(linesNb, cluster.Count - posicion);
-            SiguenLasPrimitivas(id, rank < 0 ? line : TableGetFirstLineRankFromClusterRank(id, rank) + line, -borradas);
+            SiguenLasPrimitivas(id, rank, line, -borradas);
             cluster.RemoveRange(posicion, borradas);
             return borradas;
         }
@@ -400,10 +400,11 @@ namespace KD.SDK
         /// the host keeps them in step: lines inserted in (negative: deleted from) the 3D entities
         /// insert (delete) their clusters.
         /// </summary>
-        private void SiguenLasPrimitivas(CatalogEnum.TableId id, int linea, int lineasNb)
+        private void SiguenLasPrimitivas(CatalogEnum.TableId id, int rank, int line, int lineasNb)
         {
             if (id != CatalogEnum.TableId.TableIdEntity3d)
                 return;
+            int linea = rank < 0 ? line : TableGetFirstLineRankFromClusterRank(id, rank) + line;
             var clusters = TablaDe(CatalogEnum.TableId.T_3DCODES).Clusters;
             if (linea > clusters.Count)
                 return;
