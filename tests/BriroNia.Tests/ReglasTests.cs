@@ -33,7 +33,7 @@ namespace BriroNia.Tests
             var diagonal = new ucMedidasDiagonal("600") { LI = 500, LD = 600, D = 600 };
             int msj;
             Assert.False(diagonal.DatosValidos(out msj));
-            Assert.Equal(Constantes.MSJ_CALCULODIAGONALLILDBIG_INT, msj);
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT, msj);
             diagonal.LD = 400;
             Assert.True(diagonal.DatosValidos(out msj));
             Assert.Equal(-1, msj);
@@ -41,13 +41,13 @@ namespace BriroNia.Tests
             // reach the diagonal.
             diagonal.LI = 700;
             Assert.False(diagonal.DatosValidos(out msj));
-            Assert.Equal(Constantes.MSJ_CALCULODIAGONALLILDBIG_INT, msj);
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT, msj);
             diagonal.LI = 200;
             Assert.False(diagonal.DatosValidos(out msj));
             Assert.Equal(Constantes.MSJ_CALCULODIAGONAL_INT, msj);
             var derecho = new ucMedidasDiagonalCD("600") { CI = 600, CD = 300, D = 600 };
             Assert.False(derecho.DatosValidos(out msj));
-            Assert.Equal(Constantes.MSJ_CALCULODIAGONALLILDBIG_INT, msj);
+            Assert.Equal(Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT, msj);
         }
 
         [Fact]

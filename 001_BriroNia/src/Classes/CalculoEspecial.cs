@@ -198,21 +198,21 @@ namespace BriroNia.Classes
                 SCIS.SaveObjectState(idObject);
 
 
-                bool jestioInOk =
+                bool especialComprobado =
                     _CapituloEspecial.CompruebaEspecial(comparer);
                 bool coloca = false;
 
 
                 // A deferred special operation is read now, before the script changes, and run at
                 // the end.
-                string especialdiferido = _Appli.Scene.RecuperarVariable(_IdObject, "SOR_");
+                string especialdiferido = _Appli.Scene.RecuperarVariable(_IdObject, SpecialOperationInvoke.SOR);
                 #region COMPRUEBA ESPECIALES
 
                 //Comprobamos para quitar especiales
                 bool aplicadotambienespeciales = CompruebaEstadoEspecialesActual(idObject, comparer);
 
                 #region JESTION para aplicar especiales
-                if (jestioInOk)
+                if (especialComprobado)
                 {
                     coloca =
                            ColocarEspecial(articulo, _CapituloEspecial.ArticuloEspecial);
@@ -227,7 +227,7 @@ namespace BriroNia.Classes
                 {
                     //Obtenemos los datos de la plantilla especial            
                     bool existenteComponenteEspecialColocado = false;
-                    bool existenToperacionesEspeciales = false;
+                    bool existenOperacionesEspeciales = false;
                     List<string> refoperacionesEspeciales = new List<string>();
                     List<int> idsConOperacionesEspeciales = new List<int>();
                     string refText = "";
@@ -249,7 +249,7 @@ namespace BriroNia.Classes
 
                         foreach (Articulo especial in _CapituloEspecial.ArticuloEspecial)
                         {
-                            if (especial != null && CheckComponeneteEspecialColocado(especial, blockCode))
+                            if (especial != null && CheckComponenteEspecialColocado(especial, blockCode))
                             {
                                 string scriptBloque = _Appli.Scene.ObjectGetInfo(bloqueId, SceneEnum.ObjectInfo.OI_CUSTOM_INFO4);
 
@@ -261,11 +261,11 @@ namespace BriroNia.Classes
                                     existenteComponenteEspecialColocado = true;
                                 }
 
-                                if (!existenToperacionesEspeciales)
+                                if (!existenOperacionesEspeciales)
                                 {
                                     //Sólo sería un único componente el que ejecuta operaciones especiales.    
-                                    existenToperacionesEspeciales = !string.IsNullOrEmpty(CapituloEspecial.RecuperaOperacionDeReferencia(refText));
-                                    if (existenToperacionesEspeciales)
+                                    existenOperacionesEspeciales = !string.IsNullOrEmpty(CapituloEspecial.RecuperaOperacionDeReferencia(refText));
+                                    if (existenOperacionesEspeciales)
                                     {
                                         refoperacionesEspeciales.Add(refText);
                                         idsConOperacionesEspeciales.Add(bloqueId);
@@ -286,7 +286,7 @@ namespace BriroNia.Classes
                     }
 
                     int iLoop = 0;
-                    if (existenToperacionesEspeciales && _CapituloEspecial.ExistenOperacionesEspeciales)
+                    if (existenOperacionesEspeciales && _CapituloEspecial.ExistenOperacionesEspeciales)
                     {
                         foreach (string refOp in refoperacionesEspeciales)
                         {
@@ -311,7 +311,7 @@ namespace BriroNia.Classes
                     // Runs against the object itself, whose deferred marker is then cleared.
                     _IdObject = idObject;
                     LaunchSpecialOperationInvoke(especialdiferido);                    
-                    _Appli.Scene.ObjectSetCustomInfo(_IdObject, "", "SOR_");  
+                    _Appli.Scene.ObjectSetCustomInfo(_IdObject, "", SpecialOperationInvoke.SOR);  
                 }
 
                 #endregion
@@ -536,7 +536,7 @@ namespace BriroNia.Classes
         /// A block counts when its code equals the special's parent block or appears anywhere in
         /// that block's script; an empty code never counts.
         /// </summary>
-        private bool CheckComponeneteEspecialColocado(Articulo especial, string blockCode)
+        private bool CheckComponenteEspecialColocado(Articulo especial, string blockCode)
         {
             return (blockCode == especial.TablaArticulosPadre.BloquePadre.Codigo && !string.IsNullOrEmpty(blockCode))
                 || (especial.TablaArticulosPadre.BloquePadre.Script.Contains(blockCode) && !string.IsNullOrEmpty(blockCode));
@@ -1108,18 +1108,18 @@ namespace BriroNia.Classes
             // looks for, with the same translations object; each value sits on its own line so the
             // reader can cut it at the next newline.
             nuevaDescripcion +=
-                Environment.NewLine + string.Format(ladoenc + "{0}", (object)LENC);
+                Environment.NewLine + string.Format(ladoenc + "{0}", LENC);
             nuevaDescripcion +=
                 Environment.NewLine + string.Format(fondoenc + "{0}", PENC.ToString());
             // Negative side values are left out of the text, so reading the description back gives
             // -1 for that side.
             if (LIZQ >= 0)
             {
-                nuevaDescripcion += Environment.NewLine + string.Format(ladoizq + "{0}", (object)LIZQ.ToString());
+                nuevaDescripcion += Environment.NewLine + string.Format(ladoizq + "{0}", LIZQ.ToString());
             }
             if (LDER >= 0)
             {
-                nuevaDescripcion += Environment.NewLine + string.Format(ladoder + "{0}", (object)LDER.ToString());
+                nuevaDescripcion += Environment.NewLine + string.Format(ladoder + "{0}", LDER.ToString());
             }
             return nuevaDescripcion;
         }
@@ -1187,16 +1187,16 @@ namespace BriroNia.Classes
             if (d > 0)
             {
                 nuevaDescripcion +=
-                Environment.NewLine + string.Format(ladoenc + "{0}", (object)li.ToString());
+                Environment.NewLine + string.Format(ladoenc + "{0}", li.ToString());
                 nuevaDescripcion +=
                     Environment.NewLine + string.Format(fondoenc + "{0}", ld.ToString());
-                nuevaDescripcion += Environment.NewLine + string.Format(ladosdiagonal + "{0}", (object)d.ToString());
+                nuevaDescripcion += Environment.NewLine + string.Format(ladosdiagonal + "{0}", d.ToString());
 
             }
             if (d <= 0)
             {
-                nuevaDescripcion += Environment.NewLine + string.Format(ladoizq + "{0}", (object)li.ToString());
-                nuevaDescripcion += Environment.NewLine + string.Format(ladoder + "{0}", (object)ld.ToString());
+                nuevaDescripcion += Environment.NewLine + string.Format(ladoizq + "{0}", li.ToString());
+                nuevaDescripcion += Environment.NewLine + string.Format(ladoder + "{0}", ld.ToString());
             }
 
 

@@ -60,7 +60,7 @@ namespace BriroNia.Classes
         public const int CTRL_LTIPOCAJEO_INT = 6;
         public const int CTRL_LREFERENCIA_INT = 7;
         public const int CTRL_TTGUARDAR_INT = 8;
-        public const int CTRL_TTIMPRIMI_INT = 9;
+        public const int CTRL_TTIMPRIMIR_INT = 9;
         public const int CTRL_TTSALIR_INT = 10;
         public const int CTRL_LANCHURAMM_INT = 11;
         public const int CTRL_LENMM_INT = 12;
@@ -90,7 +90,7 @@ namespace BriroNia.Classes
         public const int CTRL_MNU_MODIFICAR_DIAGONAL_INT = 36;
         public const int MSJ_DATOSDIAGONAL_INT = 37;
         public const int MSJ_CALCULODIAGONAL_INT = 38;
-        public const int MSJ_CALCULODIAGONALLILDBIG_INT = 39;
+        public const int MSJ_CALCULODIAGONAL_LILDBIG_INT = 39;
         public const int D_DIAGONAL_CI_INT = 40;
         public const int D_DIAGONAL_CD_INT = 41;
         public const int CE_CHAFLAN_DERECHO_INT = 42;

@@ -14,7 +14,7 @@ namespace BriroNia.Classes
             if (li <= 0 || ld <= 0 || d <= 0)
                 return 0;
             return Math.Round(constRad * Math.Acos(
-                    (Math.Pow((double)li, 2) + Math.Pow((double)ld, 2) - Math.Pow((double)d, 2)) /
+                    (Math.Pow(li, 2) + Math.Pow(ld, 2) - Math.Pow(d, 2)) /
                     (2 * (double)li * (double)ld)), 1);
         }
 

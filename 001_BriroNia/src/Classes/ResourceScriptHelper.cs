@@ -41,7 +41,7 @@ namespace BriroNia.Classes
 
             // Catalogue name of the last object placed in the scene; the resource is exported from
             // it.
-            _ObjectCatName = (string) _Appli.Scene.ObjectGetInfo((int) KD.SDK.SceneEnum.SpecialObject.objectLast, KD.SDK.SceneEnum.ObjectInfo.objectCatalogName);
+            _ObjectCatName = _Appli.Scene.ObjectGetInfo((int) KD.SDK.SceneEnum.SpecialObject.objectLast, KD.SDK.SceneEnum.ObjectInfo.objectCatalogName);
             _ExportOK = appli.CatalogExportResourceFromName(_ObjectCatName, tempPath + resource, false);
             _ResourceFile = tempPath + resource;
         }

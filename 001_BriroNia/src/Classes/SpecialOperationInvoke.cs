@@ -50,7 +50,6 @@ namespace BriroNia.Classes
             // index 1 the component list and index 2 the drawer note. An object with no locked
             // children has no index 1, so nothing is restored.
             var statePlusInfoCajeo = GetObjectStateInCustomInfo(idObject).Split(new string[] { "@" }, StringSplitOptions.RemoveEmptyEntries);
-            int idLen = (idObject.ToString() + "@").Length;
             if (statePlusInfoCajeo.Count() > 1)
             {
                 var state = statePlusInfoCajeo[1].Split(new string[] { STRING_STATE_SEP }, StringSplitOptions.RemoveEmptyEntries).ToList();

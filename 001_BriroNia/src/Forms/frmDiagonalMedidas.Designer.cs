@@ -239,7 +239,7 @@ namespace BriroNia.Forms
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "Diagonal";
             this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.frmDiagonalMedidas_FormClosing);
-            this.Load += new System.EventHandler(this.frmEncastreMedidas_Load);
+            this.Load += new System.EventHandler(this.frmDiagonalMedidas_Load);
             this.pTitulo.ResumeLayout(false);
             this.pTitulo.PerformLayout();
             this.pBotones.ResumeLayout(false);

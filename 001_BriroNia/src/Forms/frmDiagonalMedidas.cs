@@ -238,7 +238,7 @@ namespace BriroNia.Forms
             Close();
         }
 
-        private void frmEncastreMedidas_Load(object sender, EventArgs e)
+        private void frmDiagonalMedidas_Load(object sender, EventArgs e)
         {
             CargarTraducciones();
             CargarCombos();
@@ -502,7 +502,7 @@ namespace BriroNia.Forms
         #endregion
 
 
-        private void PrintImage2(object o, PrintPageEventArgs e)
+        private void PrintWindowImage(object o, PrintPageEventArgs e)
         {
             //Take a screenshot of the window
 
@@ -553,7 +553,7 @@ namespace BriroNia.Forms
             lTitulo.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LTITULO_DIAG_INT], _Appli.GetLanguage());
             tToolTipAyuda.SetToolTip(bGuardarCambios, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTGUARDAR_INT], _Appli.GetLanguage()));
             tToolTipAyuda.SetToolTip(bSalir, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTSALIR_INT], _Appli.GetLanguage()));
-            tToolTipAyuda.SetToolTip(bImprimir, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTIMPRIMI_INT], _Appli.GetLanguage()));
+            tToolTipAyuda.SetToolTip(bImprimir, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTIMPRIMIR_INT], _Appli.GetLanguage()));
         }
 
         /// <summary>

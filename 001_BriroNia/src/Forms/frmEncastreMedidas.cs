@@ -264,10 +264,10 @@ namespace BriroNia.Forms
             }
             catch (Exception ex)
             {
-                string msjErrorGuardando = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_ERRORGUARDANDO_INT], _Appli.GetLanguage());
-                string msjError2 = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_ERROR2_INT], _Appli.GetLanguage());
-                string msjPilaDeLlamadas = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_PILADELLAMADAS_INT], _Appli.GetLanguage());
-                string msjAtención = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
+                string msjErrorGuardando = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERRORGUARDANDO_INT], _Appli.GetLanguage());
+                string msjError2 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERROR2_INT], _Appli.GetLanguage());
+                string msjPilaDeLlamadas = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_PILADELLAMADAS_INT], _Appli.GetLanguage());
+                string msjAtención = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
                 MessageBox.Show(msjErrorGuardando + fichero + Environment.NewLine +
                                 msjError2 + ex.Message + Environment.NewLine + msjPilaDeLlamadas + Environment.NewLine + ex.StackTrace,
                                 msjAtención, MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -285,10 +285,10 @@ namespace BriroNia.Forms
             // the constructors and by bSalir, so the title-bar close also lands here and asks for
             // confirmation. Any other value validates the measures.
             DialogResult result = this.DialogResult;
-            string msjAtención = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
+            string msjAtención = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
             if (result == System.Windows.Forms.DialogResult.Cancel)
             {
-                string msjCerrarVentana = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_CERRARVENTANA_INT], _Appli.GetLanguage());
+                string msjCerrarVentana = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_CERRARVENTANA_INT], _Appli.GetLanguage());
                 // Only a Cancel answer keeps the form open.
                 if (MessageBox.Show(msjCerrarVentana, msjAtención, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) == DialogResult.Cancel)
                     e.Cancel = true;
@@ -296,7 +296,7 @@ namespace BriroNia.Forms
             else
             {
                 string msj = RecuperarValoresMedidasEncastre();
-                string msjError1 = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_ERROR1_INT], _Appli.GetLanguage());
+                string msjError1 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERROR1_INT], _Appli.GetLanguage());
 
                 // Any validation message blocks the close whichever button is pressed, because
                 // e.Cancel is set after the box regardless of its result.
@@ -378,7 +378,7 @@ namespace BriroNia.Forms
             // reaches the user.
             if (!String.IsNullOrEmpty(errorValidandoDatos))
             {
-                errorValidandoDatos = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.MSJ_DATOSENCASTRE_INT], _Appli.GetLanguage());
+                errorValidandoDatos = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_DATOSENCASTRE_INT], _Appli.GetLanguage());
             }
             return errorValidandoDatos;
         }
@@ -448,7 +448,7 @@ namespace BriroNia.Forms
         /// </summary>
         /// <param name="o"></param>
         /// <param name="e"></param>
-        private void PrintImage2(object o, System.Drawing.Printing.PrintPageEventArgs e)
+        private void PrintWindowImage(object o, System.Drawing.Printing.PrintPageEventArgs e)
         {
             int x = System.Windows.Forms.SystemInformation.WorkingArea.X;
             int y = System.Windows.Forms.SystemInformation.WorkingArea.Y;
@@ -478,11 +478,11 @@ namespace BriroNia.Forms
         /// </summary>
         private void CargarCombos()
         {
-            cbTipoDeCasco.Items.Add(_Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.TC_CASCO_NORMAL_INT], _Appli.GetLanguage()));
-            cbTipoDeCasco.Items.Add(_Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.TC_CASCO_RANGULAR_INT], _Appli.GetLanguage()));
-            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CE_CAJEO_CENTRAL_INT], _Appli.GetLanguage())));
-            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CE_CAJEO_IZQUIERDO_INT], _Appli.GetLanguage())));
-            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CE_CAJEO_DERECHO_INT], _Appli.GetLanguage())));
+            cbTipoDeCasco.Items.Add(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.TC_CASCO_NORMAL_INT], _Appli.GetLanguage()));
+            cbTipoDeCasco.Items.Add(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.TC_CASCO_RANGULAR_INT], _Appli.GetLanguage()));
+            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_CENTRAL_INT], _Appli.GetLanguage())));
+            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_IZQUIERDO_INT], _Appli.GetLanguage())));
+            cbTipoDeCajeo.Items.Add(Extensions.CapitalizaPrimeraLetra(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CE_CAJEO_DERECHO_INT], _Appli.GetLanguage())));
         }
         /// <summary>
         /// Sustituyo las etiquetas por sus valores traducidos
@@ -494,15 +494,15 @@ namespace BriroNia.Forms
                 //CARGA DICCIONARIO CON TODOS LOS TEXTOS TRADUCIDOS
                 _Translations = new Translations("ESP", null, BriroNia.Utils.Config.PathTranslation);
 
-            Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_FRMMEDENC_INT], _Appli.GetLanguage());
-            lLinkTraducir.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_LTRADUCIR_INT], _Appli.GetLanguage());
-            lReferencia.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_LREFERENCIA_INT], _Appli.GetLanguage());
-            lTipoDeCajeo.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_LTIPOCAJEO_INT], _Appli.GetLanguage());
-            lTipoDeCasco.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_LTIPOCASCO_INT], _Appli.GetLanguage());
-            lTitulo.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_LTITULO_INT], _Appli.GetLanguage());
-            tToolTipAyuda.SetToolTip(this.bGuardarCambios, _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_TTGUARDAR_INT], _Appli.GetLanguage()));
-            tToolTipAyuda.SetToolTip(this.bSalir, _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_TTSALIR_INT], _Appli.GetLanguage()));
-            tToolTipAyuda.SetToolTip(this.bImprimir, _Translations.RecuperaTexto(_Translations.ValoresBase[(int)Constantes.CTRL_TTIMPRIMI_INT], _Appli.GetLanguage()));
+            Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_FRMMEDENC_INT], _Appli.GetLanguage());
+            lLinkTraducir.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LTRADUCIR_INT], _Appli.GetLanguage());
+            lReferencia.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LREFERENCIA_INT], _Appli.GetLanguage());
+            lTipoDeCajeo.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LTIPOCAJEO_INT], _Appli.GetLanguage());
+            lTipoDeCasco.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LTIPOCASCO_INT], _Appli.GetLanguage());
+            lTitulo.Text = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_LTITULO_INT], _Appli.GetLanguage());
+            tToolTipAyuda.SetToolTip(this.bGuardarCambios, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTGUARDAR_INT], _Appli.GetLanguage()));
+            tToolTipAyuda.SetToolTip(this.bSalir, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTSALIR_INT], _Appli.GetLanguage()));
+            tToolTipAyuda.SetToolTip(this.bImprimir, _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.CTRL_TTIMPRIMIR_INT], _Appli.GetLanguage()));
 
         }
         #endregion

@@ -227,7 +227,7 @@ namespace BriroNia.Forms
             this.Name = "frmVigaMedidas";
             this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
             this.Text = "Viga";
-            this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.frmDiagonalMedidas_FormClosing);
+            this.FormClosing += new System.Windows.Forms.FormClosingEventHandler(this.frmVigaMedidas_FormClosing);
             this.Load += new System.EventHandler(this.frmVigaMedidas_Load);
             this.pTitulo.ResumeLayout(false);
             this.pTitulo.PerformLayout();

@@ -279,11 +279,11 @@ namespace BriroNia.Forms
             }
             catch (Exception ex)
             {
-                string p1 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERRORGUARDANDO_INT], _Appli.GetLanguage());
-                string p2 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERROR2_INT], _Appli.GetLanguage());
-                string p3 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_PILADELLAMADAS_INT], _Appli.GetLanguage());
-                string p4 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
-                MessageBox.Show(p1 + ficheroImagen + Environment.NewLine + p2 + ex.Message + Environment.NewLine + p3 + Environment.NewLine + ex.StackTrace, p4, MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                string msjErrorGuardando = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERRORGUARDANDO_INT], _Appli.GetLanguage());
+                string msjError2 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ERROR2_INT], _Appli.GetLanguage());
+                string msjPilaDeLlamadas = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_PILADELLAMADAS_INT], _Appli.GetLanguage());
+                string msjAtencion = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
+                MessageBox.Show(msjErrorGuardando + ficheroImagen + Environment.NewLine + msjError2 + ex.Message + Environment.NewLine + msjPilaDeLlamadas + Environment.NewLine + ex.StackTrace, msjAtencion, MessageBoxButtons.OK, MessageBoxIcon.Hand);
             }
 
             // Close is still called after a failed save, and the error message has already been
@@ -291,15 +291,15 @@ namespace BriroNia.Forms
             this.Close();
         }
 
-        private void frmDiagonalMedidas_FormClosing(object sender, FormClosingEventArgs e)
+        private void frmVigaMedidas_FormClosing(object sender, FormClosingEventArgs e)
         {
             DialogResult dret = this.DialogResult;
-            string p4 = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
+            string msjAtencion = _Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_ATENCION_INT], _Appli.GetLanguage());
             // A Cancel result asks the user to confirm. Answering Cancel keeps the window open.
             if (dret == System.Windows.Forms.DialogResult.Cancel)
             {
 
-                if (MessageBox.Show(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_CERRARVENTANA_INT], _Appli.GetLanguage()), p4, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Cancel)
+                if (MessageBox.Show(_Translations.RecuperaTexto(_Translations.ValoresBase[Constantes.MSJ_CERRARVENTANA_INT], _Appli.GetLanguage()), msjAtencion, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) == System.Windows.Forms.DialogResult.Cancel)
                 {
                     e.Cancel = true;
                     return;
@@ -410,20 +410,18 @@ namespace BriroNia.Forms
             Bitmap ret = null;
             if (showRef == true)
             {
-                Rectangle bounds = new Rectangle(0, 0, pCargadorControlMedidas.Width, pCargadorControlMedidas.Height);
                 ret = new Bitmap(pCargadorControlMedidas.Width, pCargadorControlMedidas.Height);
                 pCargadorControlMedidas.DrawToBitmap(ret, new Rectangle(0, 0, pCargadorControlMedidas.Width, pCargadorControlMedidas.Height));
             }
             else
             {
-                Rectangle bounds = new Rectangle(0, 0, pCargadorControlMedidasImagen.Width, pCargadorControlMedidasImagen.Height);
                 ret = new Bitmap(pCargadorControlMedidasImagen.Width, pCargadorControlMedidasImagen.Height);
                 pCargadorControlMedidasImagen.DrawToBitmap(ret, new Rectangle(0, 0, pCargadorControlMedidasImagen.Width, pCargadorControlMedidasImagen.Height));
             }
             return ret;
 
         }
-        private void PrintImage2(object o, PrintPageEventArgs e)
+        private void PrintWindowImage(object o, PrintPageEventArgs e)
         {
             int x = SystemInformation.WorkingArea.X;
             int y = SystemInformation.WorkingArea.Y;

@@ -130,7 +130,7 @@ namespace BriroNia.Forms.UserControls
             _Appli = appli;
         }
 
-        private void ucMedidasEncastreCentral_Load(object sender, EventArgs e)
+        private void ucMedidasDiagonal_Load(object sender, EventArgs e)
         {
             // Translations must run before CargarValores, which captures the label text as the
             // format template.
@@ -212,7 +212,7 @@ namespace BriroNia.Forms.UserControls
                     validos = (this.LI + this.LD > this.D && this.LI < this.D);
                     if (this.LI >= this.D)
                     {
-                        msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
+                        msjError = Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT;
                     }
                     if (this.LI + this.LD <= this.D)
                     {
@@ -228,7 +228,7 @@ namespace BriroNia.Forms.UserControls
                     validos &= (this.LI + this.LD > this.D && this.LD < this.D);
                     if (this.LD >= this.D)
                     {
-                        msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
+                        msjError = Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT;
                     }
                     if (this.LI + this.LD <= this.D)
                     {

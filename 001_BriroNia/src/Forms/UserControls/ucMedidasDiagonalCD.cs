@@ -103,7 +103,7 @@ namespace BriroNia.Forms.UserControls
 
         #endregion
 
-        private void ucMedidasEncastreCentral_Load(object sender, EventArgs e)
+        private void ucMedidasDiagonalCD_Load(object sender, EventArgs e)
         {
             // Translations run first because CargarValores takes the translated label text as the
             // "{0}" format for the width.
@@ -181,7 +181,7 @@ namespace BriroNia.Forms.UserControls
                     // Each side must be shorter than D, and both together longer than D.
                     datosOk = (this.CI + this.CD > this.D && this.CI < this.D);
                     if (this.CI >= this.D)
-                        msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
+                        msjError = Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT;
                     if (this.CI + this.CD <= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONAL_INT;
 
@@ -191,7 +191,7 @@ namespace BriroNia.Forms.UserControls
                     // The returned value needs both this check and the one on CI.
                     datosOk &= (this.CI + this.CD > this.D && this.CD < this.D);
                     if (this.CD >= this.D)
-                        msjError = Constantes.MSJ_CALCULODIAGONALLILDBIG_INT;
+                        msjError = Constantes.MSJ_CALCULODIAGONAL_LILDBIG_INT;
                     if (this.CI + this.CD <= this.D)
                         msjError = Constantes.MSJ_CALCULODIAGONAL_INT;
                 }
@@ -278,7 +278,7 @@ namespace BriroNia.Forms.UserControls
             // When d is longer than li + ld or shorter than their difference, the ratio falls
             // outside [−1, 1] and Math.Acos returns NaN.
             return Math.Round(constRad * Math.Acos(
-                    ( Math.Pow((double)li, 2) + Math.Pow((double)ld, 2) - Math.Pow((double)d, 2) ) / 
+                    ( Math.Pow(li, 2) + Math.Pow(ld, 2) - Math.Pow(d, 2) ) / 
                     ( 2 * (double)li * (double)ld)), 1);
         }
 

@@ -113,7 +113,7 @@ namespace BriroNia.Forms.UserControls
             _Appli = appli;
         }
 
-        private void ucMedidasEncastreCentral_Load(object sender, EventArgs e)
+        private void ucMedidasDiagonalCI_Load(object sender, EventArgs e)
         {
             // Translations must run before CargarValores, which captures the label text as the
             // format template.

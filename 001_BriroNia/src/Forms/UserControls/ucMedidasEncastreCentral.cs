@@ -238,7 +238,7 @@ namespace BriroNia.Forms.UserControls
             }
         }
         #endregion
-        #region Proiedades
+        #region Propiedades
 
         public string LIZQ
         {
@@ -266,7 +266,7 @@ namespace BriroNia.Forms.UserControls
 
         #endregion
 
-        #region ProiedadesInt
+        #region PropiedadesInt
 
         /// <summary>
         /// Blank or non-numeric text reads as 0. The setters replace the text with the plain

@@ -83,7 +83,7 @@ namespace BriroNia.Forms.UserControls
             this.Margin = new System.Windows.Forms.Padding(3, 4, 3, 4);
             this.Name = "ucMedidasEncastreCentralRincon";
             this.Size = new System.Drawing.Size(392, 360);
-            this.Load += new System.EventHandler(this.ucMedidasEncastreCentralLAbierta_Load);
+            this.Load += new System.EventHandler(this.ucMedidasEncastreCentralRincon_Load);
             ((System.ComponentModel.ISupportInitialize)(this.pbImagen)).EndInit();
             this.ResumeLayout(false);
             this.PerformLayout();

@@ -44,7 +44,7 @@ namespace BriroNia.Forms.UserControls
         /// Translation must run before CargarValores stores the label text as the width template.
         /// Reversed, the formatted width would be overwritten.
         /// </summary>
-        private void ucMedidasEncastreCentralLAbierta_Load(object sender, EventArgs e)
+        private void ucMedidasEncastreCentralRincon_Load(object sender, EventArgs e)
         {
             //Traducimos
             CargarTraducciones();
@@ -155,7 +155,7 @@ namespace BriroNia.Forms.UserControls
             
         }
         #endregion
-        #region Proiedades
+        #region Propiedades
 
         public string LDER
         {
@@ -177,7 +177,7 @@ namespace BriroNia.Forms.UserControls
 
         #endregion
 
-        #region ProiedadesInt
+        #region PropiedadesInt
        
         /// <summary>
         /// Blank or non-numeric text reads as 0. The setters write the plain number back.

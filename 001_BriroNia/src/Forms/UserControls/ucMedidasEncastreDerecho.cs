@@ -152,7 +152,7 @@ namespace BriroNia.Forms.UserControls
             }
         }
         #endregion
-        #region Proiedades
+        #region Propiedades
 
         /// <summary>
         /// LIZQ reads and writes tbLongLado, the only side box in this panel.
@@ -177,7 +177,7 @@ namespace BriroNia.Forms.UserControls
 
         #endregion
 
-        #region ProiedadesInt
+        #region PropiedadesInt
 
         /// <summary>
         /// Blank or non-numeric text reads as 0.

@@ -47,7 +47,7 @@ namespace BriroNia.Forms.UserControls {
         }
 
         //-----------------------------------------------------------------------------------------
-        private void ucMedidasEncastreDerechoLAbierta_Load(object sender, EventArgs e) {
+        private void ucMedidasEncastreDerechoRincon_Load(object sender, EventArgs e) {
             // Translation must run before CargarValores, which takes the label text at that moment
             // as the format template for the width.
             CargarTraducciones();

@@ -49,7 +49,7 @@ namespace BriroNia.Forms.UserControls {
         }
 
         // ----------------------------------------------------------------------------------------
-        private void ucMedidasEncastreIzquierdoLAbierta_Load(object sender, EventArgs e) {
+        private void ucMedidasEncastreIzquierdoRincon_Load(object sender, EventArgs e) {
             // Must run before CargarValores, which takes the label text at that moment as the
             // width template.
             CargarTraducciones();

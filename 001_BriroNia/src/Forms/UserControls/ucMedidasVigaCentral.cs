@@ -59,7 +59,7 @@ namespace BriroNia.Forms.UserControls
             this._Appli = appli;
         }
 
-        private void ucMedidasEncastreCentral_Load(object sender, EventArgs e)
+        private void ucMedidasVigaCentral_Load(object sender, EventArgs e)
         {
             // Translation must run before CargarValores, which takes the label text as its format
             // template.

@@ -75,7 +75,7 @@ namespace BriroNia.Forms.UserControls
             this.Margin = new System.Windows.Forms.Padding(3, 4, 3, 4);
             this.Name = "ucMedidasVigaInferior";
             this.Size = new System.Drawing.Size(392, 330);
-            this.Load += new System.EventHandler(this.ucMedidasEncastreCentral_Load);
+            this.Load += new System.EventHandler(this.ucMedidasVigaInferior_Load);
             ((System.ComponentModel.ISupportInitialize)(this.pbImagen)).EndInit();
             this.ResumeLayout(false);
             this.PerformLayout();
