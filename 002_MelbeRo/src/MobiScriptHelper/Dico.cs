@@ -233,7 +233,7 @@ namespace MelbeRo.MobiScriptHelper
             string descripcionInicio = "";
             string descripcionFin = "";
             string descripcionCortaEstablecer = "";
-            bool textoEcontradoTraducido = false;
+            bool textoEncontradoTraducido = false;
 
             descripcionFin = "";
             bool textoEncontradoOriginal = descripcionCorta == descripcionInicio;
@@ -317,16 +317,16 @@ namespace MelbeRo.MobiScriptHelper
             // text equals the description gets it.
             if (!String.IsNullOrEmpty(descripcionFin))
             {
-                textoEcontradoTraducido = this._Catalog.DicoSetStringFromKey(descripcion, this._LanguageDestino, descripcionFin);
+                textoEncontradoTraducido = this._Catalog.DicoSetStringFromKey(descripcion, this._LanguageDestino, descripcionFin);
 
-                if (!textoEcontradoTraducido)
+                if (!textoEncontradoTraducido)
                 {
                     int dicoLinesCount = this._Catalog.DicoGetLinesNb();
                     for (int j = 0; j < dicoLinesCount; j++)
                     {
                         if (this._Catalog.DicoGetStringFromLineRank(j, this._LanguageOrigen) == descripcion)
                         {
-                            textoEcontradoTraducido = this._Catalog.DicoSetStringFromLineRank(j, this._LanguageDestino, descripcionFin);
+                            textoEncontradoTraducido = this._Catalog.DicoSetStringFromLineRank(j, this._LanguageDestino, descripcionFin);
                         }
                     }
                 }
@@ -337,7 +337,7 @@ namespace MelbeRo.MobiScriptHelper
             {
                 // The short label key is the short description and reference joined by "#"; lines
                 // matching the short description alone are also updated.
-                textoEcontradoTraducido = this._Catalog.DicoSetStringFromKey(descripcionCorta + "#" + referencia, this._LanguageDestino, descripcionCortaEstablecer);
+                textoEncontradoTraducido = this._Catalog.DicoSetStringFromKey(descripcionCorta + "#" + referencia, this._LanguageDestino, descripcionCortaEstablecer);
 
                 textoEncontradoOriginal = this._Catalog.DicoGetStringFromKey(descripcionCorta + "#" + referencia, this._LanguageOrigen) != "";
                 int dicoLinesCount = this._Catalog.DicoGetLinesNb();
@@ -345,13 +345,13 @@ namespace MelbeRo.MobiScriptHelper
                 {
                     if (this._Catalog.DicoGetStringFromLineRank(j, this._LanguageOrigen) == descripcionCorta)
                     {
-                        textoEcontradoTraducido = this._Catalog.DicoSetStringFromLineRank(j, this._LanguageDestino, descripcionCortaEstablecer);
+                        textoEncontradoTraducido = this._Catalog.DicoSetStringFromLineRank(j, this._LanguageDestino, descripcionCortaEstablecer);
                     }
                 }
             }
 
 
-            if (!textoEcontradoTraducido)
+            if (!textoEncontradoTraducido)
             {
                 if (articulo != null)
                 {

@@ -242,13 +242,13 @@ namespace MelbeRo.MobiScriptHelper
         /// </summary>
         public bool WriteByReferencia(int rank = -1, int line = -1)
         {
-            int rank2 = LineRank(Referencia, rank, line, true, false);
-            if (rank2 <= 0 && 
-                ReadReferencia(rank2, line) != Referencia)
+            int referenceLine = LineRank(Referencia, rank, line, true, false);
+            if (referenceLine <= 0 && 
+                ReadReferencia(referenceLine, line) != Referencia)
             {
-                rank2 = InsertLine(rank, line);
+                referenceLine = InsertLine(rank, line);
             }
-            return Write(rank, rank2);
+            return Write(rank, referenceLine);
         }        
         
         /// <summary>
@@ -689,13 +689,13 @@ namespace MelbeRo.MobiScriptHelper
         /// </summary>
         public bool WriteByReferencia(int rank = -1, int line = -1)
         {
-            int rank2 = LineRank(Referencia, rank, line, true, false);
-            if (rank2 <= 0 &&
-                ReadReferencia(rank2, line) != Referencia)
+            int referenceLine = LineRank(Referencia, rank, line, true, false);
+            if (referenceLine <= 0 &&
+                ReadReferencia(referenceLine, line) != Referencia)
             {
-                rank2 = InsertLine(rank, line);
+                referenceLine = InsertLine(rank, line);
             }
-            return Write(rank, rank2);
+            return Write(rank, referenceLine);
         }
 
         public bool Write(int rankN = -1, int lineN = -1)
@@ -981,13 +981,13 @@ namespace MelbeRo.MobiScriptHelper
         /// </summary>
         public bool WriteByReferencia(int rank, int line)
         {
-            int rank2 = LineRank(_Referencia, rank, line, true, false);
-            if (rank2 <= 0 &&
-                ReadReferencia(rank2, line) != Referencia)
+            int referenceLine = LineRank(_Referencia, rank, line, true, false);
+            if (referenceLine <= 0 &&
+                ReadReferencia(referenceLine, line) != Referencia)
             {
-                rank2 = InsertLine(rank, line);
+                referenceLine = InsertLine(rank, line);
             }
-            return Write(rank, rank2);
+            return Write(rank, referenceLine);
         }
         public bool Write(int rank, int line)
         {

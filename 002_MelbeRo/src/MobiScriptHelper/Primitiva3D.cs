@@ -449,46 +449,41 @@ namespace MelbeRo.MobiScriptHelper
         {
             
             bool isOk = false;
-            bool isOk2 = false;
+            bool isOkColumna = false;
 
             isOk = WriteCodigo(rank, line);
-            // isOk2 is overwritten by the next write, so this assignment has no effect on the
-            // result.
-            isOk2 = isOk;
 
-            string ent3D = CurrentCatalog.TableGetLineInfo(KD.SDK.CatalogEnum.TableId.T_3DCODES, rank, line, 1);
-
-            isOk2 = WriteEntidad3D(rank, line);
+            isOkColumna = WriteEntidad3D(rank, line);
             // Once isOk is false it stays false; otherwise it takes the result of the latest
             // write.
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteTipoColor(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteTextura(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteIntensidad(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteSin(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteTexturizado(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteSentido(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteSentidoTransmitido(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteAbiertoCerrado(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteDetalle(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteNo(rank, line);
-            isOk = isOk ? isOk2 : isOk;
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteTipoColor(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteTextura(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteIntensidad(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteSin(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteTexturizado(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteSentido(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteSentidoTransmitido(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteAbiertoCerrado(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteDetalle(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteNo(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
 
-            isOk2 = WriteListaEntidades(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteEntidad2D(rank, line);
-            isOk = isOk ? isOk2 : isOk;
-            isOk2 = WriteTablaPuntosMedidas(rank, line);
-            isOk = isOk ? isOk2 : isOk;
+            isOkColumna = WriteListaEntidades(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteEntidad2D(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
+            isOkColumna = WriteTablaPuntosMedidas(rank, line);
+            isOk = isOk ? isOkColumna : isOk;
             
             
             return isOk;

@@ -370,7 +370,7 @@ namespace MelbeRo.Utils
 
             _HaveVars = ( Variables.Count > 0 );
 
-            InitBasicElmems();
+            InitBasicElems();
             InitMaximosMinimos();
         }
 
@@ -378,7 +378,7 @@ namespace MelbeRo.Utils
         /// Joins the space-separated words back into whole blocks, so "SI (A, B)" becomes one word
         /// "SI(A,B)" before ScriptElem parses it.
         /// </summary>
-        private void InitBasicElmems()
+        private void InitBasicElems()
         {
             int varNumPalabras = 0;
 
