@@ -78,9 +78,7 @@ namespace QuaneRix.Application
         {
             get
             {
-                string location = string.Empty;
-                location = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) + Path.DirectorySeparatorChar;
-                return location;
+                return Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath) + Path.DirectorySeparatorChar;
             }
         }
         public Environment()

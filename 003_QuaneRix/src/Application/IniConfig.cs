@@ -223,10 +223,10 @@ namespace QuaneRix.Application
                 {
                     if (!String.IsNullOrEmpty(l.Trim()))
                     {
-                        string home = l.Trim();
-                        if (home.StartsWith("["))
+                        string lineaLimpia = l.Trim();
+                        if (lineaLimpia.StartsWith("["))
                         {
-                            sec = home;
+                            sec = lineaLimpia;
                         }
                         else
                         {
@@ -235,7 +235,7 @@ namespace QuaneRix.Application
 
                             // A line without "=" gives an empty key and value. What follows the
                             // first "=" is kept, trimmed, so "a=b=c" gives value "b=c".
-                            string[] arr = home.Split(new[] {"="}, 2, StringSplitOptions.None);
+                            string[] arr = lineaLimpia.Split(new[] {"="}, 2, StringSplitOptions.None);
                             if (arr.Count() > 1)
                             {
                                 key = arr[0].Trim();
@@ -251,10 +251,10 @@ namespace QuaneRix.Application
 
         private IniRegister Add(string seccion, string key, string value)
         {
-            var regInss = new IniRegister(seccion, key, value, this);
-            this.Add(regInss);
+            var registro = new IniRegister(seccion, key, value, this);
+            this.Add(registro);
 
-            return regInss;
+            return registro;
         }
     }
 
@@ -298,12 +298,12 @@ namespace QuaneRix.Application
         /// </summary>
         public override bool Equals(object obj)
         {
-            var giul = obj as IniRegister;
-            if (giul != null)
+            var otro = obj as IniRegister;
+            if (otro != null)
             {
-                return _Section == giul._Section
-                    && _Key == giul._Key
-                    && _Value == giul._Value;
+                return _Section == otro._Section
+                    && _Key == otro._Key
+                    && _Value == otro._Value;
             }
             return false;
         }

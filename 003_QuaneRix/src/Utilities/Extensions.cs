@@ -56,7 +56,7 @@ namespace QuaneRix.Utilities
     public static string cultureNumberFormat(this string strModifica)
     {
         string punto_decimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator;
-        string punto_separador_decimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator; ;
+        string punto_separador_decimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator;
         string strText = "";
         strText = strModifica.Replace(".", punto_decimal);
         bool encontro = false;
@@ -117,7 +117,7 @@ namespace QuaneRix.Utilities
         return code;
     }
 
-    public static void SerializeObjtect<T>(this String path, T obj, Encoding enc = null)
+    public static void SerializeObject<T>(this String path, T obj, Encoding enc = null)
     {
         Encoding _enc = enc == null ? Encoding.Default : enc;
         XmlSerializer serializer = new XmlSerializer(obj.GetType());
@@ -152,22 +152,19 @@ namespace QuaneRix.Utilities
     public static Encoding GetTypeEncoding(this string fileName)
     {
         FileStream filer = new FileStream(fileName, FileMode.Open, FileAccess.Read);
-        Encoding encoding = GetType(filer);
+        Encoding encoding = GetFileEncoding(filer);
         filer.Close();
         return encoding;
     }
     
-    private static Encoding GetType(FileStream fs)
+    private static Encoding GetFileEncoding(FileStream fs)
     {
-        byte[] Unicode = new byte[] { 0xFF, 0xFE, 0x41 };
-        byte[] UnicodeBIG = new byte[] { 0xFE, 0xFF, 0x00 };
-        byte[] UTF8 = new byte[] { 0xEF, 0xBB, 0xBF }; //带BOM
         Encoding reVal = Encoding.Default;
 
         BinaryReader r = new BinaryReader(fs, Encoding.Default);
-        int _i;
-        int.TryParse(fs.Length.ToString(), out _i);
-        byte[] ss = r.ReadBytes(_i);
+        int longitud;
+        int.TryParse(fs.Length.ToString(), out longitud);
+        byte[] ss = r.ReadBytes(longitud);
         // Plain ASCII content also passes the UTF-8 check, so it is reported as UTF-8.
         if (IsUTF8Bytes(ss) || (ss[0] == 0xEF && ss[1] == 0xBB && ss[2] == 0xBF))
         {
