@@ -415,7 +415,7 @@ Public Class Presupuesto
 		Dim customer As String = esceneInsitutil.Cliente.Apellidos
 		Dim customerFirstName As String = xmlReader.GetValue(navClienteScene, "CustomerFirstName")
 		Dim customerAddress1 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress1")
-		Dim customerAddress12 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress2")
+		Dim customerAddress2 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress2")
 		Dim customerAddress3 As String = xmlReader.GetValue(navClienteScene, "CustomerAddress3")
 		Dim customerZipCode As String = xmlReader.GetValue(navClienteScene, "CustomerZipCode")
 		Dim customerCity As String = xmlReader.GetValue(navClienteScene, "CustomerCity")
@@ -427,8 +427,8 @@ Public Class Presupuesto
 		paragraph.AddLineBreak()
 		paragraph.AddText(customerAddress1)
 		paragraph.AddLineBreak()
-		If (Not String.IsNullOrEmpty(customerAddress12)) Then
-			paragraph.AddText(customerAddress12)
+		If (Not String.IsNullOrEmpty(customerAddress2)) Then
+			paragraph.AddText(customerAddress2)
 			paragraph.AddLineBreak()
 		End If
 		If (Not String.IsNullOrEmpty(customerAddress3)) Then
@@ -463,26 +463,26 @@ Public Class Presupuesto
 		row.Cells(4).AddParagraph(modelPriceColumn)
 
 
-		Dim momentHeardingsIterator As XPathNodeIterator = xmlReader.Navigator.Select("/Scene/Headings/Heading[@TopicCode='0']/Detail[@Type='5']")
-		Dim momentHeardingNavigator As XPathNavigator = Nothing
-		Dim momentHeardingIndex As Integer = 0
+		Dim momentHeadingsIterator As XPathNodeIterator = xmlReader.Navigator.Select("/Scene/Headings/Heading[@TopicCode='0']/Detail[@Type='5']")
+		Dim momentHeadingNavigator As XPathNavigator = Nothing
+		Dim momentHeadingIndex As Integer = 0
 		Dim rectificadoCaraVista As String = ""
 		Dim rectificadoCaraVistaName As String = ""
 		Dim rectificadoCaraOculta As String = ""
 		Dim rectificadoCaraOcultaName As String = ""
-		Do While momentHeardingsIterator.MoveNext()
-			momentHeardingNavigator = momentHeardingsIterator.Current
+		Do While momentHeadingsIterator.MoveNext()
+			momentHeadingNavigator = momentHeadingsIterator.Current
 			' The first type 5 detail fills the "Preforación" value. Every later one overwrites
 			' the "Tirador" value, so with three or more details the last one wins. With none,
 			' both stay empty.
-			If (momentHeardingIndex = 0) Then
-				rectificadoCaraVista = xmlReader.GetValue(momentHeardingNavigator, "Code")
-				rectificadoCaraVistaName = xmlReader.GetValue(momentHeardingNavigator, "Name")
+			If (momentHeadingIndex = 0) Then
+				rectificadoCaraVista = xmlReader.GetValue(momentHeadingNavigator, "Code")
+				rectificadoCaraVistaName = xmlReader.GetValue(momentHeadingNavigator, "Name")
 			Else
-				rectificadoCaraOculta = xmlReader.GetValue(momentHeardingNavigator, "Code")
-				rectificadoCaraOcultaName = xmlReader.GetValue(momentHeardingNavigator, "Name")
+				rectificadoCaraOculta = xmlReader.GetValue(momentHeadingNavigator, "Code")
+				rectificadoCaraOcultaName = xmlReader.GetValue(momentHeadingNavigator, "Name")
 			End If
-			momentHeardingIndex += 1
+			momentHeadingIndex += 1
 		Loop
 
 		' modelName is inserted between single quotes, so it must not contain one itself. Only
@@ -766,20 +766,20 @@ Public Class Presupuesto
 				Dim subItemsNav As XPathNavigator = subItemIterator.Current
 				subItemIterator = subItemsNav.SelectChildren("SubItem", "")
 				Do While subItemIterator.MoveNext()
-					Dim subIte As ItemDO = New ItemDO
+					Dim subItem As ItemDO = New ItemDO
 					subItemsNav = subItemIterator.Current()
-					subIte.ItemDOFromXml(xmlReader, subItemsNav, rectificadoVista, If(_EsPresupuesto, "pre", "ped"))
+					subItem.ItemDOFromXml(xmlReader, subItemsNav, rectificadoVista, If(_EsPresupuesto, "pre", "ped"))
 					Dim row2 As Row = Me._Table.AddRow()
 					' RowFromItemDO receives modelTotalBruto before this parent item's own line is
 					' added at the end of the loop body. Only the parent line is added to
 					' modelTotalBruto here.
-					subIte.RowFromItemDO(row2, TableGray, posicion, modelTotalBruto)
+					subItem.RowFromItemDO(row2, TableGray, posicion, modelTotalBruto)
 					' The quantity is applied only after the row has been built. The row therefore
 					' sees the PrecioBruto set by ItemDOFromXml, while the report list receives
 					' quantity × that value.
-					subIte.PrecioBruto = subIte.Cantidad * subIte.PrecioBruto
-					subIte.Clase = "0M"
-					items.Add(subIte)
+					subItem.PrecioBruto = subItem.Cantidad * subItem.PrecioBruto
+					subItem.Clase = "0M"
+					items.Add(subItem)
 				Loop
 				modelTotalBruto += modelPrecioTotalBrutoModelo
 				posicion += 1
@@ -1251,8 +1251,8 @@ Public Class Presupuesto
 
 		If (_Appli IsNot Nothing) Then
 			' Obtenemos el volumen y los ajustes del kcd
-			Dim bbbVolHeight As String = _Appli.Scene.SceneGetInfo(KD.SDK.SceneEnum.SceneInfo.InfoBoundingVolHeight)
-			If (bbbVolHeight.Contains("cm")) Then
+			Dim boundingVolHeight As String = _Appli.Scene.SceneGetInfo(KD.SDK.SceneEnum.SceneInfo.InfoBoundingVolHeight)
+			If (boundingVolHeight.Contains("cm")) Then
 				' Volume scaling depends on the text the scene returns for the bounding-volume
 				' height. If it contains "cm", the sum is divided by 10^6; otherwise it is divided
 				' by 10^9. For example, 2,500,000 becomes 2.5 in the first case and 0.0025 in the

@@ -71,7 +71,7 @@ Partial Class frmMain
         Me.tbEquivalenciaMoneda = New System.Windows.Forms.TextBox()
         Me.lEquivalencia = New System.Windows.Forms.Label()
         Me.lEquivalenciaMoneda = New System.Windows.Forms.Label()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.bGuardarEquivalencia = New System.Windows.Forms.Button()
         Me.lCambioOrientativo = New System.Windows.Forms.Label()
         Me.tpConfigComplementos = New System.Windows.Forms.TabPage()
         Me.tbNotaPresupuesto = New System.Windows.Forms.TextBox()
@@ -414,7 +414,7 @@ Partial Class frmMain
         Me.gbConfigPresupuesto.Controls.Add(Me.tbEquivalenciaMoneda)
         Me.gbConfigPresupuesto.Controls.Add(Me.lEquivalencia)
         Me.gbConfigPresupuesto.Controls.Add(Me.lEquivalenciaMoneda)
-        Me.gbConfigPresupuesto.Controls.Add(Me.Button1)
+        Me.gbConfigPresupuesto.Controls.Add(Me.bGuardarEquivalencia)
         Me.gbConfigPresupuesto.Controls.Add(Me.lCambioOrientativo)
         Me.gbConfigPresupuesto.Dock = System.Windows.Forms.DockStyle.Fill
         Me.gbConfigPresupuesto.Location = New System.Drawing.Point(0, 0)
@@ -582,14 +582,14 @@ Partial Class frmMain
         Me.lEquivalenciaMoneda.TabIndex = 24
         Me.lEquivalenciaMoneda.Text = "$"
         '
-        'Button1
+        'bGuardarEquivalencia
         '
-        Me.Button1.Location = New System.Drawing.Point(156, 122)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(82, 22)
-        Me.Button1.TabIndex = 26
-        Me.Button1.Text = "Guardar"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.bGuardarEquivalencia.Location = New System.Drawing.Point(156, 122)
+        Me.bGuardarEquivalencia.Name = "bGuardarEquivalencia"
+        Me.bGuardarEquivalencia.Size = New System.Drawing.Size(82, 22)
+        Me.bGuardarEquivalencia.TabIndex = 26
+        Me.bGuardarEquivalencia.Text = "Guardar"
+        Me.bGuardarEquivalencia.UseVisualStyleBackColor = True
         '
         'lCambioOrientativo
         '
@@ -845,7 +845,7 @@ Partial Class frmMain
     Friend WithEvents lEquivalenciaMoneda As Label
     Friend WithEvents lEquivalencia As Label
     Friend WithEvents tbEquivalenciaMoneda As TextBox
-    Friend WithEvents Button1 As Button
+    Friend WithEvents bGuardarEquivalencia As Button
     Friend WithEvents lCambioOrientativo As Label
     Friend WithEvents Label2 As Label
     Friend WithEvents tbIncrementoVolumen As TextBox

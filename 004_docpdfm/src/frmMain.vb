@@ -338,7 +338,7 @@ Public Class frmMain
             If ((tbPasswordPre.Text.CompareTo(claveInicialDesencriptada) = 0 Or tbPasswordPre.Text.CompareTo("<MASTER_PASSWORD>") = 0)) Then
                 gbAccessPresupuesto.Visible = False
                 gbConfigPresupuesto.Visible = True
-                ' _DatoEquivalenciaEuros stays 0 until this runs. If Button1 is used before then,
+                ' _DatoEquivalenciaEuros stays 0 until this runs. If bGuardarEquivalencia is used before then,
                 ' a rate of 0 is saved, and AGlobales maps it to 1.
                 _DatoEquivalenciaEuros = RequestHttp.CambioMoneda
                 lCambioOrientativo.Text = "Cambio actual: " + _DatoEquivalenciaEuros.ToString
@@ -404,7 +404,7 @@ Public Class frmMain
     ''' Applies the fetched rate and saves through the same path as the Guardar buttons, including
     ''' the confirmation message.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bGuardarEquivalencia.Click
         GlobalesVariables.GEquivalenciaMoneda = _DatoEquivalenciaEuros
         tbEquivalenciaMoneda.Text = _DatoEquivalenciaEuros.ToString
         Me.bGuardarConfigPresupuesto_Click(sender, e)

@@ -129,7 +129,7 @@ Public Class VentanaTests
             frm.Show()
             Desbloquea(frm, ini)
             Assert.Equal("Cambio actual: " + 1.25.ToString(), Ctrl(Of Label)(frm, "lCambioOrientativo").Text)
-            Pulsa(frm, "tpConfigPresupuesto", "Button1")
+            Pulsa(frm, "tpConfigPresupuesto", "bGuardarEquivalencia")
             Assert.Equal(1.25.ToString(), New IniFile(ini).Read("EquivalenciaMoneda", "DocPdfMexConfig"))
             Assert.Equal(1.25, GlobalesVariables.GEquivalenciaMoneda)
             Assert.Equal({"Datos de configuración guardados correctamente"}, dialogos.Mensajes)
