@@ -248,7 +248,7 @@ namespace BriroNia.Forms
             string at = "";
             // Control de elección del tipo de casco en función de lo guardado en el mueble
             cbTipoDeCajeo.SelectedIndex = 0;
-            cbTipoDeCasco.SelectedIndex = 0;
+            cbTipoDeCasco.SelectedIndex = CASCO_NORMAL;
             at = _Scene.ObjectGetScript(_IdObject);
             // The chamfer side is read from the cajeo itself, while the carcass type comes from
             // the parent's script.
@@ -259,7 +259,7 @@ namespace BriroNia.Forms
             TipoChaflan = tipoChaflan;
             if (tipoCasco)
             {
-                cbTipoDeCasco.SelectedIndex = 1;
+                cbTipoDeCasco.SelectedIndex = CASCO_RINCON;
             }
             // An empty value means no side is stored, so the first side stays selected.
             if (tipoChaflan != "")

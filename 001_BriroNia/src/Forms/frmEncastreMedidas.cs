@@ -104,8 +104,8 @@ namespace BriroNia.Forms
             // which rebuilds the drawing and reads cbTipoDeCajeo.Items[SelectedIndex], and with
             // cajeo still at -1 that read would throw. PENC is still 0 here, so the controls built
             // by these two events get no dimensions.
-            this.cbTipoDeCajeo.SelectedIndex = 0;
-            this.cbTipoDeCasco.SelectedIndex = 0;
+            this.cbTipoDeCajeo.SelectedIndex = CAJEO_TIPO_CENTRAL;
+            this.cbTipoDeCasco.SelectedIndex = CASCO_NORMAL;
             nombreScript = _Scene.ObjectGetScript(_IdObject);
             string codigoObjetoArmario = _Scene.ObjectGetInfo(_IdCajeo, KD.SDK.SceneEnum.ObjectInfo.OI_CUSTOM_STRING10);
 
@@ -114,7 +114,7 @@ namespace BriroNia.Forms
             TipoCasco = esRincon;
             TipoCajeo = tipoCajeo;
             if (esRincon == true)
-                cbTipoDeCasco.SelectedIndex = 1;
+                cbTipoDeCasco.SelectedIndex = CASCO_RINCON;
 
             // An empty type means none was detected, and the combo stays on the central recess.
             // The text is capitalized to match the items added in CargarCombos, since IndexOf
