@@ -184,7 +184,7 @@ namespace BriroNia.Forms
 
             string vigaScript = "";
             vigaScript = _Scene.ObjectGetScript(_IdObject);
-            string vigaSeleccionado = _Scene.ObjectGetInfo(_IdViga, (KD.SDK.SceneEnum.ObjectInfo)49);
+            string vigaSeleccionado = _Scene.ObjectGetInfo(_IdViga, KD.SDK.SceneEnum.ObjectInfo.SIObjExtra7);
 
             bool tipoCasco = CapituloEspecial.DetectaTipoDeCascoRincon(vigaScript);
             string tipoChaflan = CapituloEspecial.DetectaTipoDeChaflan(vigaSeleccionado);
